@@ -889,6 +889,10 @@ Public Class xeroAccountCached
         bank = 5
         na = 6
         paymentAccount = 7
+        ' Names the add-in uses for the same filters. BankAcOnly sets no class (validate never finds the
+        ' bank class); its caller's AccountTypeFilter "BANK" keeps it to bank accounts.
+        Purchases = expense : Sales = revenue : liab = liability : asst = asset : payment = paymentAccount
+        none = all : Normal = all : BankAcOnly = all
     End Enum
     Public Class accountClass
         Public AccountID As String

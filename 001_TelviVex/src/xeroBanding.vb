@@ -226,6 +226,7 @@ Public Class xeroBanding
         all
         INVOICE
         sales
+        [Default] = all
     End Enum
     ''' <summary>
     ''' Returns the chosen code, optionally followed by ", " and its name. It returns "" when

@@ -14,6 +14,7 @@ Public Class xeroContactRecord
         all
         customer
         supplier
+        none = all
     End Enum
 
 #Region "SUB OJECTS"

@@ -157,5 +157,6 @@ Public Class xeroProductItemRecord
         all = 0
         sales = 1
         purchase = 2
+        none = all
     End Enum
 End Class

@@ -12,6 +12,9 @@ Public Class xeroTaxCode
         all = 0
         purchase
         sales
+        ' Names the add-in uses for the same filters.
+        Purchases = purchase : purch = purchase : PurchasesOnly = purchase : SalesOnly = sales
+        none = all : Normal = all : BothPurchasesAndSales = all
     End Enum
 
     ''' <summary>
