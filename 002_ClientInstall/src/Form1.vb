@@ -63,8 +63,8 @@ Public Class Form1
 
             syncFolder(r, Installation.CommonNetworkPath & "\Examples", Installation.LocalWokingDirectory & "\Examples")
             syncFolder(r, Installation.CommonNetworkPath & "\OtherFiles", Installation.LocalWokingDirectory & "\OtherFiles")
-            syncFolder(r, Installation.CommonNetworkPath & "\OtherFiles\ChillKat32", Installation.LocalWokingDirectory & "\OtherFiles\ChillKat32")
-            syncFolder(r, Installation.CommonNetworkPath & "\OtherFiles\ChillKat64", Installation.LocalWokingDirectory & "\OtherFiles\ChillKat64")
+            syncFolder(r, My.Computer.FileSystem.GetParentPath(Installation.CommonNetworkPath) & "\OtherFiles\ChillKat32", Installation.LocalWokingDirectory & "\OtherFiles\ChillKat32")
+            syncFolder(r, My.Computer.FileSystem.GetParentPath(Installation.CommonNetworkPath) & "\OtherFiles\ChillKat64", Installation.LocalWokingDirectory & "\OtherFiles\ChillKat64")
             syncFolder(r, Installation.CommonNetworkPath & "\Network", Installation.LocalWokingDirectory & "\Network")
 
             Globals.debugLogToAddinExpressFolder("install finished " & r & " files", "", "", "", "", "", "", "", "", "", "")

@@ -15,7 +15,7 @@ Public Class Form1
     ''' Starts with a backslash because Button1_Click appends it directly to the
     ''' LocalApplicationData folder path.
     ''' </summary>
-    Dim onFinishOpenExample As String = "\RenbeRio_0_Examples\Opening Sheet.xlsx"
+    Dim onFinishOpenExample As String = "\WelneNex Online\RenbeRio_0_Examples\Opening Sheet.xlsx"
     Dim AccountsName As String = "Online Accounts"
     Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Long
     Private Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Long) As Long
@@ -429,7 +429,7 @@ step2:
     ''' </summary>
     Public Function SetAccountsPackageToWorkWith() As String
         SetAccountsPackageToWorkWith = "POSTTRANONLINE"
-        onFinishOpenExample = "\RenbeRio_0_Examples\Opening Sheet.xlsx"
+        onFinishOpenExample = "\WelneNex Online\RenbeRio_0_Examples\Opening Sheet.xlsx"
     End Function
 
 End Class

@@ -112,7 +112,7 @@ Public Class zInstallation
     ''' </summary>
     Private Sub init(ByVal appID As String, settingsRegName As String)
         LocalWokingDirectory = Tools.Registry.getLocalUser("Software\" & settingsRegName & "\Settings", "WorkingDirectory", "")
-        CommonNetworkPath = Tools.Registry.getLocalUser("Software\" & settingsRegName & "\Settings", "CommonNetworkPath", "")
+        CommonNetworkPath = Tools.Registry.getLocalUser("Software\" & settingsRegName & "\Settings", "ClientInstallDirectory", "")
         Select Case appID
             Case "POSTTRANONLINE"
                 appDataDirectory = "WelneNex Online"
@@ -411,8 +411,8 @@ Public Class zInstallation
         init(appID, settingsRegName)
 
         Dim shortCutFolder As String = ""
-        ' CheckShortCutFolderExists fills shortCutFolder only when it has just created the folder,
-        ' so an empty value below means the Start-menu Programs folder was missing.
+        ' CheckShortCutFolderExists leaves shortCutFolder empty only when the Start-menu Programs
+        ' folder is missing.
         If CheckShortCutFolderExists(startMenuDirectory, shortCutFolder) Then
             debugLogToAddinExpressFolder("Adding shourtcuts " & Environment.GetFolderPath(Environment.SpecialFolder.StartMenu) & "\Programs" & shortCutFolder)
             CreateShortCut(shortCutFolder, LocalWokingDirectory & "\WelneNexDonkey.exe", "Disable add-in in Excel", "/OFF")
@@ -428,9 +428,9 @@ Public Class zInstallation
         End If
     End Sub
     ''' <summary>
-    ''' Returns True and the new path only after creating the folder; it returns False with an empty
-    ''' path when the folder already exists or the current user's Start-menu Programs folder is
-    ''' missing.
+    ''' Returns True and the new path only after creating the folder; it returns False with the path
+    ''' when the folder already exists, or with an empty path when the current user's Start-menu
+    ''' Programs folder is missing.
     ''' </summary>
     Private Function CheckShortCutFolderExists(ByVal folderName As String, ByRef shortCutFolder As String) As Boolean
         Dim CurrentUserFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.StartMenu) & "\Programs"
@@ -441,7 +441,6 @@ Public Class zInstallation
                 My.Computer.FileSystem.CreateDirectory(newFolder)
                 Return True
             Else
-                shortCutFolder = ""
                 Return False
             End If
         Else
