@@ -1,6 +1,3 @@
-Imports CRUDWithCachingLib
-Imports zsettings
-Imports XeroApp
 Imports TelviVex
 
 ''' <summary>

@@ -1,6 +1,5 @@
 Option Explicit On
 
-Imports TelviVex.xeroDB
 
 ''' <summary>
 ''' Runs one import pass over the active sheet for the import type fixed at construction. It

@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.IO
-Imports RenbeRio.Microsoft.Office.Interop
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports System.Runtime.CompilerServices
 Imports System.Text.RegularExpressions

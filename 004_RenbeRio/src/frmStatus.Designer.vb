@@ -88,8 +88,8 @@ Partial Class frmStatus
 
     End Sub
 
-    Friend WithEvents txtLable1 As Label
-    Friend WithEvents txtLable2 As Label
+    Public WithEvents txtLable1 As Label
+    Public WithEvents txtLable2 As Label
     Friend WithEvents Button1 As Button
     Friend WithEvents PictureBox1 As PictureBox
 End Class

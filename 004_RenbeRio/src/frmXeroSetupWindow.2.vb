@@ -7,7 +7,6 @@ Imports Microsoft.VisualBasic
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Linq
-Imports TelviVex.xeroOAuth.Xero.Api
 
 Partial Public Class frmXeroSetupWindow
     Inherits System.Windows.Forms.Form

@@ -1,5 +1,4 @@
 Imports AddinExpress.XL
-Imports XeroAPI
 Imports Microsoft.Win32
 Imports AddinExpress.MSO
 Imports System.IO
@@ -76,18 +75,7 @@ Partial Public Class frmXeroSetupWindow
 #End Region
 
     ''' <summary>
-    ''' switchTabVisible starts as semireg_switches, because a new enum field holds 0 and
-    ''' semireg_switches is the member set to 0.
+    ''' switchTabVisible starts as NOM, the switchTab member that holds 0.
     ''' </summary>
     Private switchTabVisible As switchTab
-    ''' <summary>
-    ''' switchTab is Integer-based with explicit values 0 to 2. Converting any other Integer, for
-    ''' example 5, with CType succeeds without error and yields an unnamed value, which matches no
-    ''' member in a Select Case and falls to Case Else.
-    ''' </summary>
-    Enum switchTab
-        semireg_switches = 0
-        eonly_switches = 1
-        company_setup = 2
-    End Enum
 End Class

@@ -45,6 +45,7 @@ Public Class xeroCreateExampleTempalate
         Globals.excelHelper.ActiveSheetSetCellJustification(rngAsString, zExcel.justificationType.xlRight, zExcel.justificationType.xlBottom)
         Globals.excelHelper.ActiveSheetCellBold(rngAsString, True)
         Globals.excelHelper.ActiveSheetCellWhite(DataCol & row, setToBold, OverideColour)
+        Globals.excelHelper.ActiveSheetSelectCellRange(DataCol & row)
         ' The tag ID is sent as a comma-terminated list, the same form MakeNewSheet builds in
         ' Columntag. Total fields pass 0 here.
         Globals.templateStructure.tagDefinitions.DesignWindowInsertTagsSelected("Create new sheet", TagID & ",", False, True)

@@ -262,11 +262,11 @@ Public Class xeroImport_TransReceipts
 
                 '' agreeded that any type of extract can be done
                 LastErrorPosition2 = "startByGettingsSettings 3"
-                ' Only the exactMatch extract mode works without the overpayment ID column. Every
+                ' Only the DebtorsInvoicesOnly extract mode works without the overpayment ID column. Every
                 ' other mode needs TLOverPayID so that lines can be allocated to existing
                 ' overpayments.
                 Select Case xeroReceiptsMatcher.outStandingTrans.extractMode
-                    Case xeroReceiptsMatcherClass.ExtractModeType.exactMatch
+                    Case xeroReceiptsMatcherClass.ExtractModeType.DebtorsInvoicesOnly
                     Case Else
                         If TLOverPayIDCol = 0 Then
                             MsgBox("If THExtractMode is to allocate to overpayments you need a column for the Overpayments ID called TLOverPayID (from [Tags] window).", vbCritical, ApplicationName)
@@ -1040,7 +1040,7 @@ Public Class xeroImport_TransReceipts
 
         Dim transactionLineCount As Long = 1
 
-        Dim trans As New xeroTransPay.transactionHeaderClass '(of possibly many lines)
+        Dim trans As New TelviVex.xeroTransPay.transactionHeaderClass '(of possibly many lines)
 
         With trans
             .THPayDate = THTransDate
@@ -1068,7 +1068,7 @@ Public Class xeroImport_TransReceipts
             ' stand-alone overpayments carrying their own row, reference and date.
             If kvp.Value.TLOverPayContactID <> "" Then
                 'this is an overpayment posting
-                Dim ovrNew As New xeroTransPay.PostNewOverpayments
+                Dim ovrNew As New TelviVex.xeroTransPay.PostNewOverpayments
                 ovrNew.Amount = kvp.Value.TLRcPayment
                 ovrNew.row = kvp.Value.RowNumber
                 ovrNew.TLOverPayContactID = kvp.Value.TLOverPayContactID
@@ -1087,7 +1087,7 @@ Public Class xeroImport_TransReceipts
                 'this is an invoice allocation
                 If kvp.Value.TLOverPayID = "" Then
                     'this is an allocation
-                    Dim invA As New xeroTransPay.Invoices
+                    Dim invA As New TelviVex.xeroTransPay.Invoices
                     invA.InvoiceID = kvp.Value.InvoiceID
                     invA.Amount = kvp.Value.allocateAmount
                     trans.Invoice.Add(invA)
@@ -1169,7 +1169,7 @@ Public Class xeroImport_TransReceipts
         ' True means the batch request went through. Each cache entry still carries its own result
         ' in retErrorDesc, so entries are marked individually.
         If xeroOnLine.curDB.transactions.transPayment.welneNexactionBatchPayments(DataErrorText, outText) = True Then
-            For Each kvp As xeroTransPay.postingCacheClass In xeroOnLine.curDB.transactions.transPayment.postingCache
+            For Each kvp As TelviVex.xeroTransPay.postingCacheClass In xeroOnLine.curDB.transactions.transPayment.postingCache
                 If kvp.retErrorDesc = "" Then
                     'This has been successfully posted
 
@@ -1240,7 +1240,7 @@ Public Class xeroImport_TransReceipts
             ' error.
             Dim msid As String = "Xero returned:" & DataErrorText
 
-            For Each kvp As xeroTransPay.postingCacheClass In xeroOnLine.curDB.transactions.transPayment.postingCache
+            For Each kvp As TelviVex.xeroTransPay.postingCacheClass In xeroOnLine.curDB.transactions.transPayment.postingCache
                 AccountrowX = 0
 
                 For Each row As Long In kvp.rows
@@ -1273,7 +1273,7 @@ Public Class xeroImport_TransReceipts
     ''' DataErrorText. The status window is closed on every path once the loop starts.
     ''' </summary>
     Public Function welneNexactionAllocateOverpayments(ByRef DataErrorText As String, statusToDisplay As String) As Boolean
-        Dim reply As List(Of xeroTransPay.Overpayments) = xeroOnLine.curDB.transactions.transPayment.overPaymentAllocationList
+        Dim reply As List(Of TelviVex.xeroTransPay.Overpayments) = xeroOnLine.curDB.transactions.transPayment.overPaymentAllocationList
 
 
         ' With nothing queued, the status window is not shown and True is returned.
@@ -1308,7 +1308,7 @@ Public Class xeroImport_TransReceipts
     ''' Exceptions are handled as in welneNexactionAllocateOverpayments.
     ''' </summary>
     Public Function welneNexactionOverpayments(ByRef DataErrorText As String, statusToDisplay As String) As Boolean
-        Dim reply As List(Of xeroTransPay.PostNewOverpayments) = xeroOnLine.curDB.transactions.transPayment.overPaymentNewList
+        Dim reply As List(Of TelviVex.xeroTransPay.PostNewOverpayments) = xeroOnLine.curDB.transactions.transPayment.overPaymentNewList
 
 
         If reply.Count = 0 Then

@@ -1,4 +1,4 @@
-Imports RenbeRio.TelviVex
+Imports TelviVex
 Imports System.Text.RegularExpressions
 
 ''' <summary>

@@ -1,4 +1,3 @@
-Imports RenbeRio.zXeroLib
 ''' <summary>
 ''' Routes the extract and import commands by the tag read from the current sheet's A1 cell,
 ''' matched case-insensitively. A tag not listed in a Select does nothing, but the pending

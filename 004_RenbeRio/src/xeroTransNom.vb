@@ -207,7 +207,7 @@ Public Class xeroTransNom
         If transHeaderMappings.LastCellRef <> "" And Not IsNothing(transHeader.THDate) Then
             If Not transFunctions.ValidateDate("Transaction Date", transHeader.THDate) Then
 
-                If doHeaderError(OK) Then
+                If doHeaderError(OK, DataErrorText) Then
                     Return OK
                 End If
             End If
@@ -277,7 +277,7 @@ Public Class xeroTransNom
         ' to append a balancing line to the account.
         If transHeader.THContraAcc <> "" Then
             Dim ErrMess = ""
-            If Not xeroOnLine.curDB.account.validate(transHeader.THContraAcc, ErrMess) Then
+            If Not xeroOnLine.curDB.account.validate(transHeader.THContraAcc, xeroAccountCached.account_FilterType.all, ErrMess) Then
                 If doHeaderError(OK, "Invalid Contra Nominal Account code THContraAcc") Then
                     Return OK
                 End If
@@ -291,7 +291,7 @@ Public Class xeroTransNom
         ' for the contra tax code.
         If transHeader.THContraTaxCode <> "" Then
             Dim defaltTaxRate = ""
-            If xeroOnLine.curDB.tax.validate(transHeader.THContraTaxCode, , DataErrorText, defaltTaxRate) = False Then
+            If xeroOnLine.curDB.tax.validate(transHeader.THContraTaxCode, xeroTaxCode.tax_FilterType.all, DataErrorText, defaltTaxRate, False) = False Then
                 If doHeaderError(OK, "Invalid Contra Tax Code : " & DataErrorText) Then
                     Return OK
                 End If
@@ -394,7 +394,7 @@ Public Class xeroTransNom
                         ' The code is extracted before the account is validated. An invalid
                         ' account leaves TLAccCode empty and records DataErrorText as a row error.
                         Tools.Text.ExtractCodeIfNeedBe(val)
-                        If xeroOnLine.curDB.account.validate(val, , DataErrorText) Then
+                        If xeroOnLine.curDB.account.validate(val, xeroAccountCached.account_FilterType.all, DataErrorText) Then
                             line.TLAccCode = val
                         End If
                     Case zTagBasic.TAGS.TL_AccDesc
@@ -438,7 +438,7 @@ Public Class xeroTransNom
                         If Not IsNothing(val) Then
                             Tools.Text.ExtractCodeIfNeedBe(val)
                             Dim defaltTaxRate = ""
-                            If xeroOnLine.curDB.tax.validate(val, , DataErrorText, defaltTaxRate) Then
+                            If xeroOnLine.curDB.tax.validate(val, xeroTaxCode.tax_FilterType.all, DataErrorText, defaltTaxRate, False) Then
                                 line.TLTaxCode = val
                             End If
                         End If

@@ -1,11 +1,9 @@
 #Region "Imports"
 
 Imports System.Data.SqlClient
-Imports RenbeRio.POL
 Imports GenericParsing
 Imports System.Xml.XPath
 Imports System.Xml.Xsl
-Imports RenbeRio.xeroOutstandingInvoices
 
 
 #End Region

@@ -1,3 +1,4 @@
+Imports RenbeRio.zRegistrationTopBase.basicModule
 ''' <summary>
 ''' Every licence query goes to one of two licence modules, chosen by the template's product code
 ''' override: "POSTTRAN50EXTRA" selects the extras module and any other value selects the main

@@ -1,7 +1,5 @@
-Imports RenbeRio.zzzAlerts.Alerts
 Imports System.ComponentModel
 Imports AddinExpress.MSO
-Imports XeroLib
 Imports System.DateTime
 Imports System.Math
 Imports GenericParsing

@@ -318,10 +318,10 @@ Public Class zSettings
                 ' read in where the latest netowrk installation is
                 Dim WorkingDirectory As String = Tools.Registry.getLocalUser("Software\" & settingsInRegistery & "\Settings", "WorkingDirectory")
                 ' A stored path that points at the Examples subfolder is reduced to its parent, so
-                ' Definitions.mdb is looked for in the installation folder itself.
+                ' the tag definitions are looked for in the installation folder itself.
                 WorkingDirectory = WorkingDirectory.Replace("\Examples", "")
                 Tools.logs.registeryLogSwitch = "Software\" & settingsInRegistery & "\Settings"
-                Dim filename As String = WorkingDirectory & "\Definitions.mdb"
+                Dim filename As String = WorkingDirectory & "\RenbeRio_0_Tags\ATemplateType.xml"
                 Tools.logs.debugPrintLine("initialise", "WorkingDirectory=" & WorkingDirectory)
                 Tools.logs.debugPrintLine("initialise", "Definitionfilename=" & filename)
                 If DebugOpen Then
@@ -333,7 +333,7 @@ Public Class zSettings
 
                     Dim appPath As String
                     appPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData)
-                    filename = appPath & "\renbeRio\Definitions.mdb"
+                    filename = appPath & "\renbeRio\RenbeRio_0_Tags\ATemplateType.xml"
                     If Not My.Computer.FileSystem.FileExists(filename) Then
                         MsgBox("Cannot find definitions database, " & filename & " please locate...", vbInformation, Globals.ApplicationName)
                         WorkingDirectory = ""
@@ -354,7 +354,7 @@ Public Class zSettings
                         Dim files As New OpenFileDialog
                         files.Title = "Select Definitions File"
                         files.InitialDirectory = "C:\"
-                        files.Filter = "MS Access File|*.mdb"
+                        files.Filter = "Tag definitions|ATemplateType.xml"
                         files.FilterIndex = 1
                         files.RestoreDirectory = True
 
@@ -368,9 +368,9 @@ Public Class zSettings
                         End If
                     End While
 
-                    ' The registry stores the folder that holds the chosen file, not the file
-                    ' path, to match the form read at start-up.
-                    WorkingDirectory = My.Computer.FileSystem.GetParentPath(WorkingDirectory)
+                    ' The registry stores the folder that holds the chosen file's tags folder, not
+                    ' the file path, to match the form read at start-up.
+                    WorkingDirectory = My.Computer.FileSystem.GetParentPath(My.Computer.FileSystem.GetParentPath(WorkingDirectory))
 
                     Tools.Registry.SaveLocalUser("Software\" & settingsInRegistery & "\Settings", "WorkingDirectory", WorkingDirectory)
                     Tools.logs.debugPrintLine("initialise", "ASked for WorkingDirectory=" & WorkingDirectory)

@@ -52,8 +52,9 @@ Public Class zUpdateCellsAfterLookup
                 Case "POST"
                     windowManager.CommandWelneNexaction()
                 Case "PASTE"
+                    Dim focusRow As Long = setFocusRow, focusCol As Long = setFocusCol
                     ProcessList()
-                    If setFocusRow > 0 Then excelHelper.ActiveSheetSelectCellRef(setFocusRow, setFocusCol)
+                    If focusRow > 0 Then excelHelper.ActiveSheetSelectCellRef(focusRow, focusCol)
                 Case "AndFillInOtherValues"
                     ' Data2 and Data1 are passed in swapped order, and Data3 and Data4 are
                     ' converted with Val, so non-numeric text becomes 0. The queued writes are

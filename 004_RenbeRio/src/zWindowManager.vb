@@ -79,7 +79,7 @@ Public Class zWindowManager
     ''' repopulates the tags and the current-cell properties. showTagProperties switches to the
     ''' second tab. Hiding keeps the form, so the next show reuses it.
     ''' </summary>
-    Public Sub showTagsWindows(VisibleState As Boolean, Optional showTagProperties As Boolean = False)
+    Public Sub showTagsWindows(Optional VisibleState As Boolean = True, Optional showTagProperties As Boolean = False)
 
         ' Because this is Static, it survives across calls: the pane is placed relative to Excel
         ' only on the very first show, and later shows keep wherever the user moved it, even after
@@ -860,7 +860,7 @@ Public Class zWindowManager
     ''' first, because frmStatus is used here directly. Every update also calls
     ''' Globals.templateStructControl.oneMinTock.
     ''' </summary>
-    Public Sub frmStatusUpdate(t1 As String, t2 As String)
+    Public Sub frmStatusUpdate(t1 As String, Optional t2 As String = "")
         With frmStatus
             If t1 <> "" Then
                 .txtLable1.Text = t1
