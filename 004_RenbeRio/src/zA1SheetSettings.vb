@@ -38,7 +38,7 @@ Public Class zA1SheetSettings
 
     Private CacheLoaded As Boolean = False
     ''' <summary>
-    ''' Sheet the cache was read from; a different active sheet makes the next read reload.
+    ''' Workbook!sheet the cache was read from; a different active sheet makes the next read reload.
     ''' </summary>
     Private CacheSheetName As String = ""
     Private TemplateType As String = ""
@@ -59,7 +59,7 @@ Public Class zA1SheetSettings
     End Function
 
     Private Sub LoadIfNeedBe()
-        Dim SheetName As String = excelHelper.ActiveSheetGetName()
+        Dim SheetName As String = excelHelper.Excel.ActiveWorkbook.Name & "!" & excelHelper.ActiveSheetGetName()
         If CacheLoaded And SheetName = CacheSheetName Then Exit Sub
 
         LastErrorPosition2 = "zA1SheetSettings load"
