@@ -424,7 +424,7 @@ Public Class commonEntity
     Public Function ShouldWeSkip_LoadRecsIfNeedBe(ByVal forceRefresh As Boolean, ByRef readfromCache As Boolean) As Boolean
         Dim retval As Boolean = False
 
-        If forceCacheRefreshOnNextReadFlg = True Then
+        If forceRefresh Or forceCacheRefreshOnNextReadFlg = True Then
             readfromCache = False
             Return False
         End If

@@ -69,7 +69,7 @@ Public Class frmCacheSettings
             ' the default interval for every type.
             .loadComboBox(accUpdateCombo, "Accounts", 15 * 60)
             .loadComboBox(contUpdateCombo, "Contacts", 15 * 60)
-            .loadComboBox(CurUpdateCombo, "Currency", 15 * 60)
+            .loadComboBox(CurUpdateCombo, "Currencies", 15 * 60)
             .loadComboBox(itemUpdateCombo, "Items", 15 * 60)
             .loadComboBox(taxUpdateCombo, "TaxRates", 15 * 60)
             .loadComboBox(catUpdateCombo, "TrackingCategories", 15 * 60)
@@ -510,7 +510,7 @@ Public Class frmCacheSettings
 
     Private Sub CurUpdateCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CurUpdateCombo.SelectedIndexChanged
         If LoadingCombo = True Then Exit Sub
-        xeroOnLine.cacheSettingsALL.UpdateComboChange("Currency", CurUpdateCombo)
+        xeroOnLine.cacheSettingsALL.UpdateComboChange("Currencies", CurUpdateCombo)
     End Sub
 
     Private Sub itemUpdateCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles itemUpdateCombo.SelectedIndexChanged

@@ -70,7 +70,7 @@ Public Class frmQboCacheSettings
         ' handlers pass.
         cache.loadComboBox(accUpdateCombo, "Accounts", 900)
         cache.loadComboBox(contUpdateCombo, "Contacts", 900)
-        cache.loadComboBox(CurUpdateCombo, "Currency", 900)
+        cache.loadComboBox(CurUpdateCombo, "Currencies", 900)
         cache.loadComboBox(itemUpdateCombo, "Items", 900)
         cache.loadComboBox(taxUpdateCombo, "TaxRates", 900)
         cache.loadComboBox(catUpdateCombo, "TrackingCategories", 900)
@@ -654,7 +654,7 @@ Public Class frmQboCacheSettings
 
     Private Sub CurUpdateCombo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CurUpdateCombo.SelectedIndexChanged
         If LoadingCombo = False Then
-            xeroOnLine.cacheSettingsALL.UpdateComboChange("Currency", CurUpdateCombo)
+            xeroOnLine.cacheSettingsALL.UpdateComboChange("Currencies", CurUpdateCombo)
         End If
 
     End Sub

@@ -29,6 +29,17 @@ Public Module globals
     ''' </summary>
     Public indentJson_ As Formatting = Formatting.None
 
+    ''' <summary>
+    ''' Scheme and host (e.g. "http://127.0.0.1:5590") put in place of those of the service's fixed
+    ''' addresses; blank keeps them. initialise takes it from the add-in's settings.
+    ''' </summary>
+    Public xeroServer As String = ""
+
+    Public Function xeroServerURL(url As String) As String
+        If xeroServer = "" Then Return url
+        Return Text.RegularExpressions.Regex.Replace(url, "^\w+://[^/]+", xeroServer.TrimEnd("/"c))
+    End Function
+
     ' The app's keys as registered with Xero go here.
     Public xeroClientId As String = "YOUR_XERO_CLIENT_ID"
     Public xeroClientSecret As String = "YOUR_XERO_CLIENT_SECRET"

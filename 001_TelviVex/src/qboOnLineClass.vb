@@ -253,13 +253,15 @@ Public Class qboOnLineClass
     ''' Stores the shared settings in globals, makes sure the cache folder exists, and loads the
     ''' all-company cache settings before any company cache is touched. Always returns True.
     ''' </summary>
-    Public Function initialise(ApplicationName_ As String, ByVal lastWriteFolder_ As String, ByVal cacheFolder_ As String, ByVal logJson_ As Boolean, ByVal encryptContactCache_ As Boolean) As Boolean
+    Public Function initialise(ApplicationName_ As String, ByVal lastWriteFolder_ As String, ByVal cacheFolder_ As String, ByVal logJson_ As Boolean, ByVal encryptContactCache_ As Boolean, Optional xeroServer_ As String = "") As Boolean
 
         globals.qboOnLine = Me
         globals.ApplicationName = ApplicationName_
         globals.cacheFolder = cacheFolder_
         globals.lastWriteFolder = cacheFolder_    ' unused but could do??f
         globals.encryptContactCache = encryptContactCache_
+        globals.xeroServer = xeroServer_
+        xeroConnection.jsonEndPoint = xeroServerURL(xeroConnection.jsonEndPoint)
 
 
         ' The folder must exist before loadIfNeedBe below and before any company cache file is
@@ -450,7 +452,7 @@ Public Class qboOnLineClass
         Dim json As String = ""
         ' Loads the JSON array of connections into json; the result of the call is not checked
         ' here.
-        qboOnLine.xeroConnection.getJSON("connections", json, "", "", "https://api.xero.com/connections")
+        qboOnLine.xeroConnection.getJSON("connections", json, "", "", xeroServerURL("https://api.xero.com/connections"))
 
 
         ' The elements of that array are read into TenantInfo through the JsonProperty names
@@ -466,7 +468,7 @@ Public Class qboOnLineClass
             http.Accept = "application/json"
 
             ' A transport failure leaves its error text in DataErrorText for getLastErrorMessage.
-            Dim resp As Chilkat.HttpResponse = http.QuickRequest("DELETE", "https://api.xero.com/connections/" & IdToFind)
+            Dim resp As Chilkat.HttpResponse = http.QuickRequest("DELETE", xeroServerURL("https://api.xero.com/connections/" & IdToFind))
             If http.LastMethodSuccess = False Then
                 DataErrorText = http.LastErrorText
                 Return False

@@ -766,8 +766,9 @@ Public Class xeroAccountCached
         Return saveAll(createNew, noWordsList)
     End Function
     ''' <summary>
-    ''' Serialises the queued batch with null fields omitted, then deletes every occurrence of each
-    ''' removeText string from the JSON before sending. createNew sends with putJSON, otherwise
+    ''' Serialises the queued batch with null fields omitted and empties it (the account list is
+    ''' re-read at its next load), then deletes every occurrence of each removeText string from the
+    ''' JSON before sending. createNew sends with putJSON, otherwise
     ''' postJSON. Returns False when the request fails and True when it succeeds with non-empty
     ''' text.
     ''' </summary>
@@ -781,6 +782,8 @@ Public Class xeroAccountCached
         settings.NullValueHandling = NullValueHandling.Ignore
 
         str = JsonConvert.SerializeObject(jsonPOSTData, Formatting.Indented, settings)
+        jsonPOSTData = Nothing
+        forceCacheRefreshOnNextRead()
 
         For Each txt In removeText
             str = str.Replace(txt, "")
@@ -805,8 +808,6 @@ Public Class xeroAccountCached
                 End If
             End If
         End If
-
-        xeroOnLine.curDB.contact.forceCacheRefreshOnNextRead()
 
     End Function
 

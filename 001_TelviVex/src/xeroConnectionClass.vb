@@ -364,7 +364,7 @@ Public Class xeroConnectionClass
         ' The log writes a masked placeholder instead of the token value.
         If globals.logJson Then globals.Tools.file.WriteTextToFile(cacheFolder & "\AA_JSON_POST_send.json", "token=***", -1, -1)
 
-        Dim resp As Chilkat.HttpResponse = http.PostJson("https://identity.xero.com/connect/revocation", jsonToPut)
+        Dim resp As Chilkat.HttpResponse = http.PostJson(xeroServerURL("https://identity.xero.com/connect/revocation"), jsonToPut)
         If http.LastMethodSuccess <> True Then
             Debug.WriteLine(http.LastErrorText)
             ' This path uses no vbCrLf, so the error text follows the timestamp on the same line.
@@ -450,9 +450,9 @@ Public Class xeroConnectionClass
         oauth2.ListenPort = 55568
 
         ' Provide our app's authorization and token endpoints.
-        oauth2.AuthorizationEndpoint = "https://login.xero.com/identity/connect/authorize"
+        oauth2.AuthorizationEndpoint = xeroServerURL("https://login.xero.com/identity/connect/authorize")
         ' Same token endpoint that refreshToken uses for renewals.
-        oauth2.TokenEndpoint = "https://identity.xero.com/connect/token"
+        oauth2.TokenEndpoint = xeroServerURL("https://identity.xero.com/connect/token")
 
         ' When a user successfully logs in, some HTML is displayed in the browser, such as a "Login Successful" message.
         ' Your app can provide is own HTML to be displayed here.
@@ -538,7 +538,7 @@ Public Class xeroConnectionClass
         xeroOnLine.visualFeedback.frmStatusUpdate("Please login and give permissions", "Using the browser window")
         ' The URL must be visited in a browser.
         ' This launches the system default browser.
-        Process.Start(url)
+        Tools.Internet.OpenURLInBrowser(url)
 
         ' The AuthFlowState property is an integer indicating the state of the OAuth2 authorization process.
         ' State 2 is where we are waiting for the browser to redirect to our local IP/port.
@@ -636,7 +636,7 @@ tokenStillGood:
         Dim jsonToken As New Chilkat.JsonObject
         '  The TokenEndpoint is where your app goes to get access and refresh tokens,
         ' and to refresh the access token.
-        oauth2.TokenEndpoint = "https://identity.xero.com/connect/token"
+        oauth2.TokenEndpoint = xeroServerURL("https://identity.xero.com/connect/token")
 
         oauth2.ClientId = xeroClientId
         oauth2.ClientSecret = xeroClientSecret
@@ -672,7 +672,7 @@ tokenStillGood:
         http.Accept = "application/json"
         If Not UnlockChilcatIfNeedBe(DataErrorText) Then Return False
 
-        Dim resp As Chilkat.HttpResponse = http.QuickRequest("GET", "https://api.xero.com/connections")
+        Dim resp As Chilkat.HttpResponse = http.QuickRequest("GET", xeroServerURL("https://api.xero.com/connections"))
         If http.LastMethodSuccess <> True Then
             Debug.WriteLine(http.LastErrorText)
             DataErrorText = "xero.getTenentID " & http.LastErrorText
@@ -735,9 +735,8 @@ tokenStillGood:
         refresh_token = jsonToken.StringOf("refresh_token")
         xeroTokenOnServer.sendToken(refresh_token)
 
-        ' Passing an empty code means that, with several companies, the first one listed is
-        ' chosen.
-        getTenentID("")
+        ' The open company stays selected; with none open, the first one listed is chosen.
+        getTenentID(current_OLECode)
 
         Dim saver As New tokenSaveLoadClass
         If tempID = 0 Then

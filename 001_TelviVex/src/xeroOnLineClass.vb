@@ -161,7 +161,7 @@ Public Class xeroOnLineClass
     ''' settings and gives curDB a blank company. Returns True; a failing CreateDirectory throws
     ''' instead.
     ''' </summary>
-    Public Function initialise(ApplicationName_ As String, lastWriteFolder_ As String, cacheFolder_ As String, logJson_ As Boolean, encryptContactCache_ As Boolean) As Boolean
+    Public Function initialise(ApplicationName_ As String, lastWriteFolder_ As String, cacheFolder_ As String, logJson_ As Boolean, encryptContactCache_ As Boolean, Optional xeroServer_ As String = "") As Boolean
 
         xeroOnLine = Me
 
@@ -170,6 +170,8 @@ Public Class xeroOnLineClass
         cacheFolder = cacheFolder_
         lastWriteFolder = lastWriteFolder_
         encryptContactCache = encryptContactCache_
+        xeroServer = xeroServer_
+        xeroConnection.jsonEndPoint = xeroServerURL(xeroConnection.jsonEndPoint)
 
         ' The folder must exist before loadIfNeedBe reads from it and before token or .lst
         ' files are written into it.
@@ -427,7 +429,7 @@ Public Class xeroOnLineClass
         globals.xeroOnLine.xeroConnection.refreshTokenIfNeedBe()
 
         Dim jsonresponse As String = ""
-        globals.xeroOnLine.xeroConnection.getJSON("connections", jsonresponse, "", "", "https://api.xero.com/connections")
+        globals.xeroOnLine.xeroConnection.getJSON("connections", jsonresponse, "", "", xeroServerURL("https://api.xero.com/connections"))
 
         Dim tenants As List(Of TenantInfo) = JsonConvert.DeserializeObject(Of List(Of TenantInfo))(jsonresponse)
         Dim foundId As String = FindTenantId(tenants, tenentId)
@@ -444,7 +446,7 @@ Public Class xeroOnLineClass
             http.SetRequestHeader("Authorization", "Bearer " & xeroOnLine.xeroConnection.accessToken)
             http.Accept = "application/json"
 
-            Dim resp As Chilkat.HttpResponse = http.QuickRequest("DELETE", "https://api.xero.com/connections/" & foundId)
+            Dim resp As Chilkat.HttpResponse = http.QuickRequest("DELETE", xeroServerURL("https://api.xero.com/connections/" & foundId))
 
             ' A transport failure sets DataErrorText from Chilkat. A reply with any status
             ' other than 204 returns False and leaves DataErrorText unchanged.

@@ -298,11 +298,13 @@ Public Class xeroProductCached : Inherits commonEntity
     End Function
 
     ''' <summary>
-    ''' True when the cache's server time is older than the endpoint's refresh interval. With 600
-    ''' seconds, a cache time of 09:50:00 UTC and a current time of 10:00:01, the limit is 09:50:01,
-    ''' so the result is True. Returns False while no cache object exists.
+    ''' True when a refresh was asked for, or when the cache's server time is older than the
+    ''' endpoint's refresh interval. With 600 seconds, a cache time of 09:50:00 UTC and a current
+    ''' time of 10:00:01, the limit is 09:50:01, so the result is True. Returns False while no
+    ''' cache object exists.
     ''' </summary>
     Public Function cacheShouldSyncChangesWithServer() As Boolean
+        If forceCacheRefreshOnNextReadFlg Then Return True
         If IsNothing(jsonCacheData) Then Return False
         Dim cacheSecs As Long = xeroOnLine.cacheSettingsALL.getcacheRefreshSecs(jsonEndPoint)
         Dim tempNow As Date = Date.UtcNow
@@ -704,7 +706,7 @@ Public Class xeroProductCached : Inherits commonEntity
                         If recListID.ContainsKey(ID) Then
                             ' The search key is read from the stored record before its ID entry is
                             ' removed; once that entry is gone, the key can no longer be found.
-                            Dim prodItem As xeroProductItemRecord.Item = recListID(ID).obj.value
+                            Dim prodItem As xeroProductItemRecord.Item = recListID(ID).obj
                             Dim searchKey As String = prodItem.getSearchKey
                             If recListIDforSearch.ContainsKey(searchKey) Then
                                 recListIDforSearch.Remove(searchKey)

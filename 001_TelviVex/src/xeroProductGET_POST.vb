@@ -82,7 +82,7 @@ Public Class xeroProductGET_POST
             Return False
         End If
 
-        Dim newID As String = xeroOnLine.curDB.contact.rec.ContactID
+        Dim newID As String = xeroOnLine.curDB.product.rec.ItemID
         listOfIDsToGet.Add(newID)
 
         Return True
@@ -185,7 +185,7 @@ Public Class xeroProductGET_POST
             Return False
         End If
 
-        Dim newID As String = xeroOnLine.curDB.contact.rec.ContactID
+        Dim newID As String = xeroOnLine.curDB.product.rec.ItemID
         listOfIDsToGet.Add(newID)
 
         If LoadRecs() Then
@@ -264,6 +264,7 @@ Public Class xeroProductGET_POST
         jsonPOST = Newtonsoft.Json.JsonConvert.SerializeObject(jsonPOSTData, Newtonsoft.Json.Formatting.Indented, serializerSettings)
 
         If xeroOnLine.xeroConnection.postJSON(jsonEndPoint & "?summarizeErrors=false", jsonPOST, res, 0, False) = False Then
+            Return False
         End If
 
         If jsonPOST <> "" Then

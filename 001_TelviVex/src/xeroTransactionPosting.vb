@@ -109,12 +109,12 @@ Public Class xeroTransactionPosting
 
     ''' <summary>
     ''' Asks the service to email the invoice with the given ID by posting an empty body to that
-    ''' invoice's Email sub-resource. It returns whatever postJSON returns.
+    ''' invoice's Email sub-resource; the service answers 204 (no content) once it has sent it.
     ''' </summary>
     Public Function sendEmail(ByVal InvoiceID As String)
         Dim transBody As String = ""
         Dim stringReturnContent As String = ""
-        Return xeroOnLine.xeroConnection.postJSON("Invoices/" & InvoiceID & "/Email", transBody, stringReturnContent, -1, True)
+        Return xeroOnLine.xeroConnection.postJSON("Invoices/" & InvoiceID & "/Email", transBody, stringReturnContent, 204, True)
     End Function
 
     ''' <summary>
@@ -603,6 +603,9 @@ Public Class xeroTransactionPosting
                     If .THPoAttenTo <> "" Then
                         jsonHeader.add("AttentionTo", .THPoAttenTo, False)
                     End If
+                    If .THStatus <> "" Then
+                        jsonHeader.add("Status", .THStatus, False)
+                    End If
                 Else
                     If .THTransDate > DateSerial(2000, 1, 1) Then
                         jsonHeader.add("Date", .THTransDate, False)
@@ -629,10 +632,8 @@ Public Class xeroTransactionPosting
                         End If
                     End If
 
-                    ' SQ does not set isSales itself. A quote therefore reaches the QuoteNumber
-                    ' branch only when the caller has set isSales on the header; otherwise it
-                    ' takes the branch below and sends THRef as InvoiceNumber.
-                    If .isSales Then
+                    ' Quotes are sales documents here too: Reference from THRef, number from THTransRef.
+                    If .isSales Or .isQuote Then
                         If (.THRef <> "") Then
                             jsonHeader.add("Reference", .THRef, False)
                         End If
@@ -695,7 +696,7 @@ Public Class xeroTransactionPosting
 
                 If .THDocTheme <> "" Then
                     ' The theme is given by name and turned into an ID by the docTheme lookup.
-                    jsonHeader.add("BrandingThemeID", xeroOnLine.curDB.docTheme.GetIDByName(.THDocTheme), False)
+                    jsonHeader.add("BrandingThemeID", xeroOnLine.curDB.docTheme.GetIDByCode(.THDocTheme), False)
                 End If
 
                 ' Payments are built only for sales invoices and sales credit notes with a

@@ -469,9 +469,14 @@ Public Class zzStuff
             Return r
         End Function
 
+        ' Mono cannot hand a URL to the shell, so there the desktop's opener (xdg-open on PATH) gets it.
         Public Sub OpenURLInBrowser(ByVal URL As String)
             Try
-                Process.Start(New ProcessStartInfo(URL) With {.UseShellExecute = True})
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    Process.Start(New ProcessStartInfo("xdg-open", """" & URL & """") With {.UseShellExecute = False})
+                Else
+                    Process.Start(New ProcessStartInfo(URL) With {.UseShellExecute = True})
+                End If
             Catch ex As Exception
                 Owner.logs.LogErrorMessage("Could not open " & URL, ex.Message)
             End Try

@@ -73,7 +73,7 @@ Public Class RenbeRioClass
                 ' was chosen above.
                 settings.CacheDirectory = settings.LocalWokingDirectory & "\cache_0"
                 ' The last two arguments are the development-machine flag and its negation.
-                If xeroOnLine.initialise(ApplicationName, My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Add-in Express", settings.CacheDirectory, runningOnDevMachine, Not runningOnDevMachine) = False Then
+                If xeroOnLine.initialise(ApplicationName, My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Add-in Express", settings.CacheDirectory, runningOnDevMachine, Not runningOnDevMachine, Tools.Registry.getLocalUser("Software\" & settings.settingsInRegistery & "\Settings", "XeroServer", "")) = False Then
                     MsgBox("Failed to initialise Error:" & xeroOnLine.getLastErrorMessage)
                 Else
                     Return True
@@ -97,7 +97,7 @@ Public Class RenbeRioClass
                 settings.CacheDirectory = settings.LocalWokingDirectory & "\cache_QBO"
                 Dim devMachine As Boolean = False
                 devMachine = Globals.runningOnDevMachine
-                If qboOnLine.initialise(ApplicationName, My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Add-in Express", settings.CacheDirectory, devMachine, Not Globals.runningOnDevMachine) = False Then
+                If qboOnLine.initialise(ApplicationName, My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Add-in Express", settings.CacheDirectory, devMachine, Not Globals.runningOnDevMachine, Tools.Registry.getLocalUser("Software\" & settings.settingsInRegistery & "\Settings", "XeroServer", "")) = False Then
                     MsgBox("Failed to initialise Error QBO:" & xeroOnLine.getLastErrorMessage)
                 Else
                     Return True

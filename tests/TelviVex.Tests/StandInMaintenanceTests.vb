@@ -1,0 +1,68 @@
+Imports Xunit
+
+''' <summary>
+''' Accounts, contacts and items created, updated, read back and archived on the Xero stand-in.
+''' </summary>
+<Collection("Xero stand-in")>
+Public Class StandInMaintenanceTests
+    Private ReadOnly xero As XeroStandIn
+    Private ReadOnly db As xeroCompanyClass
+
+    Public Sub New(fixture As XeroStandIn)
+        xero = fixture
+        db = xero.Open().curDB
+    End Sub
+
+    <Fact> Public Sub AccountsCreateUpdateArchive()
+        Dim acc = db.account
+        acc.LoadRecsIfNeedBe()
+        acc.addRecordToUpdate(New xeroAccountCached.accountClass With {.Code = "471", .Name = "Stand-in costs", .Type = "OVERHEADS", .TaxType = "INPUT2", .Status = "ACTIVE"})
+        Assert.True(acc.saveAll(True), DataErrorText)
+        acc.addRecordToUpdate(New xeroAccountCached.accountClass With {.Code = "472", .Name = "Stand-in fees", .Type = "OVERHEADS", .TaxType = "INPUT2", .Status = "ACTIVE"})
+        Assert.True(acc.saveAll(True), DataErrorText)
+        Assert.True(acc.getRecByCode("471"))
+
+        acc.rec.Name = "Stand-in costs renamed"
+        acc.addRecordToUpdate(acc.rec)
+        Assert.True(acc.saveAll(False), DataErrorText)
+        Assert.True(acc.deleteByCode("472"))
+
+        Assert.Equal("Stand-in costs renamed", CStr(xero.Record("Accounts", "Code", "471")("Name")))
+        Assert.Equal("ARCHIVED", CStr(xero.Record("Accounts", "Code", "472")("Status")))
+        Assert.False(acc.validate("472", xeroAccountCached.account_FilterType.all, ""))
+    End Sub
+
+    <Fact> Public Sub ContactsCreateReadUpdateArchive()
+        Dim post = db.contactGetPOST
+        post.ResetAllCache()
+        post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = "Stand-in Contact", .AccountNumber = "STD001"}, New trackExcelUpdateClass With {.excelRow = 2, .AccountNumber = "STD001"}, "")
+        Assert.True(post.saveAll(), DataErrorText)
+        db.contact.forceCacheRefreshOnNextRead()
+        post.ResetAllCache()
+        Assert.True(post.getRecByAnyThingFromServer("STD001"), DataErrorText)
+
+        Dim contact = post.rec
+        contact.Name = "Stand-in Contact Ltd"
+        post.ResetAllCache()
+        post.addRecordToUpdate(contact, New trackExcelUpdateClass With {.excelRow = 3, .ContactID = contact.ContactID}, "")
+        Assert.True(post.saveAll(), DataErrorText)
+        Assert.True(db.contact.deleteByCode("STD001"), DataErrorText)
+
+        Dim stored = xero.Record("Contacts", "AccountNumber", "STD001")
+        Assert.Equal({"Stand-in Contact Ltd", "ARCHIVED"}, {CStr(stored("Name")), CStr(stored("ContactStatus"))})
+    End Sub
+
+    <Fact> Public Sub ItemsCreateReadArchive()
+        Dim post = db.productGetPOST
+        post.ResetAllCache()
+        post.addRecordToUpdate(New xeroProductItemRecord.Item With {.Code = "STD-ITEM", .Name = "Stand-in item"}, New trackExcelUpdateClass With {.excelRow = 2}, "")
+        Assert.True(post.saveAll(), DataErrorText)
+        db.product.forceCacheRefreshOnNextRead()
+        post.ResetAllCache()
+
+        Assert.True(post.getRecByAnyThingFromServer("STD-ITEM"), DataErrorText)
+        Assert.Equal("Stand-in item", post.rec.Name)
+        Assert.True(db.product.deleteByCode("STD-ITEM"), DataErrorText)
+        Assert.Equal("ARCHIVED", CStr(xero.Record("Items", "Code", "STD-ITEM")("Status")))
+    End Sub
+End Class
