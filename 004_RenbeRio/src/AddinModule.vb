@@ -1194,7 +1194,7 @@ Public Class AddinModule
         Try
             If Me.InialiseEverything(Me, Me.ExcelApp) Then
                 Dim templateID As String = UCase(Globals.a1SheetSettings.GetTemplateTypeInCellA1())
-                happy = Globals.templateStructure.loadTagsFromDB(templateID, False)
+                happy = (Globals.templateStructure.loadTagsFromDB(templateID, False) = "True")
                 If happy Then
                     Dim accsSuite As String = Globals.settings.AccountsAppID
                     ' PTTAGS templates use DB instead of the configured accounts app ID.

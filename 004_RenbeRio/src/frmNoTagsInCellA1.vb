@@ -106,7 +106,7 @@ Public Class frmNoTagsInCellA1
                         ListItem = New System.Windows.Forms.ListViewItem
 
                         ListItem.Text = TypeCode
-                        If ID = 0 Then ListItem.Selected = True
+                        If Me.ListViewBox.Items.Count = 0 Then ListItem.Selected = True
                         ListItem.SubItems.Add(TypeName)
                         Me.ListViewBox.Items.Add(ListItem)
 
@@ -119,7 +119,7 @@ Public Class frmNoTagsInCellA1
                             ListItem = New System.Windows.Forms.ListViewItem
 
                             ListItem.Text = TypeCode
-                            If ID = 0 Then ListItem.Selected = True
+                            If Me.ListViewBox.Items.Count = 0 Then ListItem.Selected = True
                             ListItem.SubItems.Add(TypeName)
                             Me.ListViewBox.Items.Add(ListItem)
 

@@ -161,11 +161,12 @@ Partial Public Class frmXeroSetupWindow
                 End If
             Next
             If Not CurrentCompanyFound Then
-                ' The window is hidden during changeCompany(False) and shown again afterwards,
-                ' whatever the outcome of the change.
+                ' The window is hidden during changeCompany(False) and, if it was showing, shown again
+                ' afterwards (while it is being filled before ShowDialog it must stay hidden).
+                Dim wasShowing As Boolean = Me.Visible
                 Me.Hide()
                 changeCompany(False)
-                Me.Show()
+                If wasShowing Then Me.Show()
 
             End If
         End If

@@ -380,10 +380,11 @@ Public Class zExcel
     End Function
 
     ''' <summary>
-    ''' "A" gives 1, "AA" 27, in either case; "" gives 0.
+    ''' "A" gives 1, "AA" 27, in either case; "" gives 0, and so does text longer than a column name (XFD).
     ''' </summary>
     Public Function FuncGetColNoFromLetter(ByVal letters As String) As Long
         Dim col As Long = 0
+        If Len(Trim(letters)) > 3 Then Return 0
         For Each ch As Char In UCase(Trim(letters))
             col = col * 26 + (Asc(ch) - Asc("A") + 1)
         Next

@@ -319,7 +319,7 @@ Public Class zStructureControl
             ' or is empty. Example: "INV" then "INV" skips the load, while "INV" then "JNL"
             ' reloads.
             If Last_A1CellValue <> Current_A1CellValue Or Current_A1CellValue = "" Then
-                If templateStructure.loadTagsFromDB(Current_A1CellValue, needToChangeNumberFormate) = True Then
+                If templateStructure.loadTagsFromDB(Current_A1CellValue, needToChangeNumberFormate) = "True" Then
                     LoadedCurrentStructureOK = True
                 End If
             Else
