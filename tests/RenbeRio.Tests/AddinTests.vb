@@ -189,7 +189,7 @@ Public Class AddinTests
         Assert.Equal(10L, templateStructure.WelneNex_TagRow)
 
         With transHeaderMappings
-            Assert.Equal("ACCREC", .GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THTransaction))
+            Assert.Equal("SI", .GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THTransaction))
             Assert.Equal("C2", .LastCellRef)
             Assert.Equal(CObj(New Date(2024, 3, 15)), .GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THTransDate))
             Assert.Equal("  Acme Ltd", .GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THContact))
