@@ -695,7 +695,7 @@ Public Class xeroTransactionPosting
 
 
                 If .THDocTheme <> "" Then
-                    ' The theme is given by name and turned into an ID by the docTheme lookup.
+                    ' The theme is given by its code and turned into an ID by the docTheme lookup.
                     jsonHeader.add("BrandingThemeID", xeroOnLine.curDB.docTheme.GetIDByCode(.THDocTheme), False)
                 End If
 

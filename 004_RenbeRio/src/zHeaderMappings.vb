@@ -78,7 +78,7 @@ Public Class zHeaderMappings
                         Dim comment As String = ActiveSheetGetCommentFromCell(r, c)
                         If comment <> "" Then
                             Dim opt As New zTagNameOption
-                            Dim tag As zTag = templateStructure.tagDefinitions.GetTagByName(opt.getTagName(comment, 0), False)
+                            Dim tag As zTag = templateStructure.tagDefinitions.GetTagByName(opt.getTagName(comment, 0), True)
                             If Not IsNothing(tag) Then
                                 If headerCells.ContainsKey(tag.TagID) Then
                                     duplicateCells.Add(tag.PostransName & " (" & headerCells(tag.TagID).CellRef & " and " & excelHelper.FuncGetColumnLetterFromNumber(c) & r & ")")

@@ -15,7 +15,7 @@ Public Class zLookup
     Public Function DoLookupOnTags(ByVal row As Long, ByVal col As Long, ByVal TagNameCellTxt As String) As Boolean
         LastErrorPosition2 = "zLookup.DoLookupOnTags"
         Dim optionName As New zTagNameOption
-        Dim tagObj As zTag = templateStructure.tagDefinitions.GetTagByName(optionName.getTagName(TagNameCellTxt, 0), False)
+        Dim tagObj As zTag = templateStructure.tagDefinitions.GetTagByName(optionName.getTagName(TagNameCellTxt, 0), True)
         If tagObj Is Nothing Then Return False
 
         Dim strTextTyped As String = excelHelper.ActiveSheetGetCellTextByRef(row, col)

@@ -68,9 +68,6 @@ Public Class zRegistrationV2
         Else
             serverURL = "https://www.registration.example/Reg/WebService/XMLfunctions.aspx"
         End If
-        ' The settings value RegistrationServer (http://host:port) points the client at another server.
-        Dim otherServer As String = Tools.Registry.getLocalUser("Software\" & settings.settingsInRegistery & "\Settings", "RegistrationServer")
-        If otherServer <> "" Then serverURL = otherServer & "/Reg/WebService/XMLfunctions.aspx"
         ProductCode = _ProductCode
         NetWorkDirectory = _NetWorkDirectory
         ProductGroup = _RsProductGroup

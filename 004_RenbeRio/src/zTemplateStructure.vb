@@ -204,6 +204,8 @@ Public Class zTemplateStructure
             Return "STARTNEW"
         End If
         If templateID = LoadedTypeCode And tagDefinitions.tagList.Count > 0 Then
+            ' Another sheet of the same type has its own columns: its tag row is read again.
+            TagLineRead = False
             SetWelneNexRowNumbers(IsTransaction)
             templateStructControl.SetCellA1(templateID)
             Return "True"

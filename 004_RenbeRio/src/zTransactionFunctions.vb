@@ -16,7 +16,7 @@ Public Class zTransactionFunctions
     ''' </summary>
     Public Const TAG_NEXT_SHEET_COMMAND As Long = 1040
     ''' <summary>
-    ''' Header tag: Y saves the workbook after a clean import.
+    ''' Header tag: set, it saves the workbook after a clean import.
     ''' </summary>
     Public Const TAG_AUTO_SAVE As Long = 1041
 
@@ -144,11 +144,11 @@ Public Class zTransactionFunctions
     End Function
 
     ''' <summary>
-    ''' Saves the workbook when header tag TAG_AUTO_SAVE starts with Y.
+    ''' Saves the workbook when header tag TAG_AUTO_SAVE (a yes/no tag) is set.
     ''' </summary>
     Public Sub TransactionSaveIfNeedBe()
         If Not transHeaderMappings.IsHeaderTagIDMapped(TAG_AUTO_SAVE) Then Exit Sub
-        If UCase(Left(Trim(transHeaderMappings.GetHeaderCellValueByTagID(TAG_AUTO_SAVE)), 1)) <> "Y" Then Exit Sub
+        If Not IsFlagSet(transHeaderMappings.GetHeaderCellValueByTagID(TAG_AUTO_SAVE)) Then Exit Sub
         Try
             excelHelper.Excel.ActiveWorkbook.Save()
         Catch ex As Exception
