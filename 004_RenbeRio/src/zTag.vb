@@ -60,7 +60,6 @@ Public Class zTag
     ''' Tags window list: 1 Tab1, 2 Tab2, 3 Tab3; 0 lets header tags go to Tab3 and the rest to Tab1.
     ''' </summary>
     Public Property TabNo As Long = 0
-    Public Property Recommended As Boolean = False
 
     Public Property ExcelColumnNo As Long = 0
 

@@ -260,7 +260,6 @@ Public Class zTemplateStructure
                 .ProVersion = NodeFlag(node, "ProVersion")
                 .ProcessManuallyImport = NodeFlag(node, "ManualImport")
                 .Hide = NodeFlag(node, "Hide")
-                .Recommended = NodeFlag(node, "Recommended")
                 .TabNo = CLng(Val(NodeText(node, "Tab")))
                 If .DataTypeID = 0 Then .DataTypeID = dataType.tText
             End With
