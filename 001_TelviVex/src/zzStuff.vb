@@ -142,9 +142,14 @@ Public Class zzStuff
             RunProcess(FileName.Trim(Chr(34)), Arguments, AppWinStyle.NormalFocus, True, False)
         End Sub
 
-        ' Opens a document or folder with the program the system has for it.
+        ' Opens a document or folder with the program the system has for it (on Unix the desktop's opener,
+        ' as Mono's shell start runs only programs).
         Public Sub OpenDocument(ByVal FileName As String)
-            RunProcess(FileName, "", AppWinStyle.NormalFocus, False, True)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                RunProcess("xdg-open", """" & FileName.Replace("\", "/") & """", AppWinStyle.NormalFocus, False, False)
+            Else
+                RunProcess(FileName, "", AppWinStyle.NormalFocus, False, True)
+            End If
         End Sub
 
         ' Starts a file (an .msi, a .bat) through the shell without waiting.
