@@ -24,6 +24,11 @@ Public Class Form1
     ''' to open the example whenever that file exists.
     ''' </summary>
     Dim OpenOnOK As String = ""
+    ''' <summary>
+    ''' The switch Form1_Load acts on: the command line, or the switch chosen in the picker. The OK
+    ''' button acts on it too.
+    ''' </summary>
+    Dim argument As String = ""
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -36,7 +41,7 @@ Public Class Form1
 
         ' Command() is the raw command line after the executable name, so a switch matches a case
         ' only when it is the sole argument and its case matches exactly.
-        Dim argument As String = Command()
+        argument = Command()
 
         ' Holding Ctrl while the program starts turns on message boxes in the shared log settings
         ' for the rest of the run.
@@ -369,9 +374,7 @@ step2:
 
             debugLogToAddinExpressFolder("OK Button: " & Command())
 
-            ' This is the original command line again, not a switch picked in the option-selection
-            ' dialog.
-            Select Case Command()
+            Select Case argument
                 Case "/ON", "/upgrade", "/install"
                     debugLogToAddinExpressFolder("OK Button: DO Something")
                     Dim WorkingDirectory As String = System.IO.Path.GetDirectoryName(Application.ExecutablePath)

@@ -116,4 +116,43 @@ Public Class InstallerTests
         Assert.Equal(Path.Combine(root, "local"), x.LocalWokingDirectory)
         Assert.Equal("WelneNex Online", x.appDataDirectory)
     End Sub
+
+    <Fact>
+    Public Sub Donkey_without_a_switch_acts_on_OK_with_the_switch_chosen_in_the_picker()
+        ' OK ends the program, so 003 runs as its own process (its own folder, and its own HOME for Mono's
+        ' registry) and its picker and result window are answered with keys through xdotool.
+        Dim app As String = Path.Combine(root, "app"), home As String = Path.Combine(root, "home")
+        Directory.CreateDirectory(app)
+        For Each f As String In {"WelneNexDonkey.exe", "Interop.IWshRuntimeLibrary.dll", "Interop.SageDataObject.dll", "GardetiaUpgradeManager.exe"}
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, f), Path.Combine(app, f))
+        Next
+        Dim settingsKey As String = Path.Combine(home, ".mono", "registry", "CurrentUser", "software", "posttranonline")
+
+        RunDonkeyAndChoose(app, home, "Home")
+        Assert.Contains("/fromInstall", File.ReadAllText(Path.Combine(app, "GardetiaUpgradeManager.log")))
+        Assert.True(Directory.Exists(settingsKey))
+
+        RunDonkeyAndChoose(app, home, "Home Down Down")
+        Assert.False(Directory.Exists(settingsKey))
+    End Sub
+
+    ''' <summary>Starts WelneNexDonkey.exe with no switch, picks the picker's line the keys move to, then presses OK.</summary>
+    Private Sub RunDonkeyAndChoose(app As String, home As String, keys As String)
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(app, "WelneNexDonkey.exe") & """") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("HOME") = home
+        Using p As Process = Process.Start(psi)
+            Xdotool("search --sync --onlyvisible --name ""WelneNex - select an option""")
+            Xdotool("key --delay 200 " & keys & " Return")
+            Xdotool("search --sync --onlyvisible --name ""Install WelneNex Online""")
+            Xdotool("key Return")
+            Assert.True(p.WaitForExit(30000))
+        End Using
+    End Sub
+
+    Private Sub Xdotool(args As String)
+        Threading.Thread.Sleep(1000)
+        Using x As Process = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.True(x.WaitForExit(30000))
+        End Using
+    End Sub
 End Class
