@@ -2,7 +2,8 @@
 ' stand-in, creates AddinModule as Add-in Express would, raises the start-up and workbook events,
 ' clicks the ribbon buttons named on the command line one by one while the Windows Forms message loop
 ' runs (the add-in's deferred commands run on its own timers), then saves the workbook and quits.
-'   ExcelHost <workbook file> [button ...]     a button is a ribbon button's Caption or Id, e.g. Tags
+'   ExcelHost <workbook file> [button ...]     a button is a ribbon button's Caption or Id, e.g. Tags,
+'                                              or a cell address, e.g. C10: the user selects that cell
 ' A workbook file that does not exist yet starts as a new workbook and is saved under that name.
 Imports AddinExpress.MSO
 
@@ -12,6 +13,7 @@ Module ExcelHost
 
     Private book As Excel.Workbook
     Private addin As RenbeRio.AddinModule
+    Private events As ADXExcelAppEvents
     Private ReadOnly buttons As New Queue(Of String)
     Private WithEvents clicker As New System.Windows.Forms.Timer With {.Interval = PauseMs}
 
@@ -41,7 +43,7 @@ Module ExcelHost
         Else
             book = app.Workbooks.Add()
         End If
-        Dim events As ADXExcelAppEvents = addin.GetContainer().Components.OfType(Of ADXExcelAppEvents)().First()
+        events = addin.GetContainer().Components.OfType(Of ADXExcelAppEvents)().First()
         Console.WriteLine("WorkbookOpen, WorkbookActivate, SheetActivate: " & book.Name)
         events.RaiseWorkbookOpen(book)
         events.RaiseWorkbookActivate(book)
@@ -59,8 +61,9 @@ Module ExcelHost
 
     ''' <summary>Clicks the next named button; once none is left, ends the message loop.</summary>
     Private Sub clicker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles clicker.Tick
-        ' Like a user, the next click (or the save) waits until the add-in's windows, other than the Tags pane, are closed.
-        If Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Visible AndAlso Not f.Modal AndAlso Not TypeOf f Is RenbeRio.frmTagsWindow) Then Return
+        ' Like a user, the next click (or the save) waits until the add-in's windows, other than the Tags pane, are closed, and
+        ' its dialogs on this thread too (a window it hides behind one, e.g. setup behind the company picker, comes back after).
+        If Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Visible AndAlso (Not f.Modal OrElse Not f.InvokeRequired) AndAlso Not TypeOf f Is RenbeRio.frmTagsWindow) Then Return
         ' Stopped while a click runs, so a dialog it opens (and its own message loop) is not clicked past.
         clicker.Stop()
         If buttons.Count = 0 Then
@@ -70,7 +73,13 @@ Module ExcelHost
         Dim name As String = buttons.Dequeue()
         Dim button As ADXRibbonButton = addin.GetContainer().Components.OfType(Of ADXRibbonButton)().FirstOrDefault(
             Function(b) String.Equals(b.Caption, name, StringComparison.OrdinalIgnoreCase) OrElse b.Id = name)
-        If button Is Nothing Then
+        If System.Text.RegularExpressions.Regex.IsMatch(name, "^[A-Z]{1,3}[0-9]+$") Then
+            ' A cell address: the user clicks that cell, and Excel reports the new selection.
+            Dim cell As Excel.Range = CType(book.ActiveSheet, Excel.Worksheet).Range(name)
+            cell.Select()
+            Console.WriteLine("Select " & name)
+            events.RaiseSheetSelectionChange(book.ActiveSheet, cell)
+        ElseIf button Is Nothing Then
             Console.WriteLine("No ribbon button " & name)
         ElseIf Not button.Visible Then
             Console.WriteLine("Ribbon button " & name & " is hidden")
