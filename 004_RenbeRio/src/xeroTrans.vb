@@ -389,7 +389,7 @@ Public Class xeroTrans
         End If
 
         LastErrorPosition2 = "ImportHeaderValues THDefSalAcc"
-        transHeader.THDefSalAcc = transHeaderMappings.GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THDefSalAcc)
+        transHeader.THDefSalAcc = NullToBlank(transHeaderMappings.GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THDefSalAcc))
         If transHeader.THDefSalAcc <> "" Then
             ' The default sales and purchase accounts are used only when the line, the contact and
             ' the product give no account (see Import_LineLogic). When validation fails, a fixed
@@ -398,7 +398,7 @@ Public Class xeroTrans
         End If
 
         LastErrorPosition2 = "ImportHeaderValues THDefPurAcc"
-        transHeader.THDefPurAcc = transHeaderMappings.GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THDefPurAcc)
+        transHeader.THDefPurAcc = NullToBlank(transHeaderMappings.GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THDefPurAcc))
         If transHeader.THDefPurAcc <> "" Then
             If Not xeroOnLine.curDB.account.validate(transHeader.THDefPurAcc, 2, DataErrorText, False, "") Then If doHeaderError(ImportHeaderValues, "Default Purcahse Nominal Account should be valid, this is only used if not specified in Transaction or Contact defaults.") = True Then Exit Function
         End If
