@@ -64,10 +64,16 @@ Public Class zTemplateStructure
     Public RowWarning As New System.Text.StringBuilder
 
     ''' <summary>
-    ''' Header tags placed on the tag row: a row value that differs from HeaderValue starts a new
-    ''' transaction.
+    ''' Header tags placed on the tag row whose value the imports record as the transaction's
+    ''' (OverideHeaderTags): a row value that differs from HeaderValue starts a new transaction.
     ''' </summary>
     Public PointerToTagsOverideHeader As New Dictionary(Of Long, zTagOverideHeader)
+    ''' <summary>
+    ''' The header tags the imports record with Import_ReadOverideHeaderValuesHaveChanged_Set: type,
+    ''' contact, date and references; a journal's narration and date. Other header tags on the tag
+    ''' row only override the header's value for their row.
+    ''' </summary>
+    Private Shared ReadOnly OverideHeaderTags As String() = {"THTransType", "THContact", "THTransDate", "THTransRef", "THRef", "CoID", "CoName", "CoAccountNum", "CoContactNum", "THNarration", "THDate"}
 
     Public tagDefinitions As New zTagDefinitions
     Public filterDefinitions As New zFilterDefinitions
@@ -323,7 +329,7 @@ Public Class zTemplateStructure
     ''' <summary>
     ''' Maps each tag named on the tag row to its column, then sets the EOF column. On transaction
     ''' templates the header structure above the tag row is read too, and with includeTagLine the
-    ''' header tags found on the tag row become override headers.
+    ''' OverideHeaderTags found on the tag row become override headers.
     ''' </summary>
     Public Function ReadTagLineFromRow(ByVal isStatic As Boolean, ByVal includeTagLine As Boolean, ByVal fromScratch As Boolean) As Boolean
         LastErrorPosition2 = "ReadTagLineFromRow"
@@ -346,7 +352,7 @@ Public Class zTemplateStructure
                 If tag.ExcelColumnNo = 0 Then
                     tag.ExcelColumnNo = c
                     If opt.doNotTrim Then DoNotTrimTags.Add(tag.TagID)
-                    If includeTagLine And Not isStatic And tag.HeaderTab Then
+                    If includeTagLine And Not isStatic And OverideHeaderTags.Contains(tag.PostransName) Then
                         PointerToTagsOverideHeader.Add(tag.TagID, New zTagOverideHeader)
                     End If
                 End If
