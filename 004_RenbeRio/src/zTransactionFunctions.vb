@@ -6,9 +6,10 @@
 Public Class zTransactionFunctions
 
     ''' <summary>
-    ''' Errors of the transaction being built; cleared when a new transaction starts.
+    ''' Errors of the transaction being built, one list for all instances (the transaction helpers
+    ''' add to it through their own); cleared when the row loop starts a new transaction.
     ''' </summary>
-    Public lineErrors As New lineErrorsClass
+    Public Shared lineErrors As New lineErrorsClass
 
     ''' <summary>
     ''' Header tag whose cell holds "PostNextSheet:SheetName" or "SwNextSheet:SheetName", the
