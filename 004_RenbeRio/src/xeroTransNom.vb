@@ -455,7 +455,7 @@ Public Class xeroTransNom
                             Import_ReadOverideHeaderValuesHaveChanged_Set(exTag.TagID, transHeader.THNarration)
                         End If
                     Case zTagBasic.TAGS.THDate
-                        If val <> "" Then
+                        If Not IsNothing(val) Then
                             transHeader.THDate = val
                             If Not transFunctions.ValidateDate("Transaction Date", transHeader.THDate) Then
                                 DataErrorText = "THDate is invalid"
