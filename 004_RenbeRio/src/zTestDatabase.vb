@@ -46,7 +46,7 @@ Public Class zTestDatabase
                     templateStructure.RowImportStartProcess()
                     Dim key As Object = templateStructure.TagRowImportGet(primaryKeyTag, False)
                     Dim DataErrorText As String = ""
-                    If CStr(key) = "" Then
+                    If Trim(templateStructure.TagRowImportGet(primaryKeyTag, False, True)) = "" Then
                         DataErrorText = primaryKeyTag.PostransName & " must be filled in"
                     ElseIf templateStructure.RowGetShouldDelete Then
                         If Not templateStructure.warnAboutDeletion(0) Then Exit Do
@@ -90,7 +90,7 @@ NextLine:
             templateStructure.RowImportEndProcess()
             CloseData()
         End Try
-        MsgBox("Imported " & Count_Add & " new, " & Count_Update & " updated, " & Count_Delete & " deleted records, with " & Count_Error & " errors.", MsgBoxStyle.Information, ApplicationName)
+        If Not SW_PostAllSilently Then MsgBox("Imported " & Count_Add & " new, " & Count_Update & " updated, " & Count_Delete & " deleted records, with " & Count_Error & " errors.", MsgBoxStyle.Information, ApplicationName)
     End Sub
 
     ''' <summary>

@@ -80,4 +80,20 @@ Public Class ImportExtractTests
         Assert.Equal(New Date(2024, 3, 20), CDate(journal("Date")))
     End Sub
 
+    <Fact>
+    Public Sub A_tag_row_without_its_key_is_refused_by_the_DB_back_end()
+        Open("Tags.txt")
+        sheetSettings.SettingSaveToSheet("A1", Path.Combine(root, "tags.db"), "Data file", zSheetSettings.dataType.Text)
+        SW_PostAllSilently = True
+
+        ' As AddinModule.ButtonImport goes for a PTTAGS sheet: no licence check on this back end.
+        Assert.True(templateStructControl.LoadStructure(zStructureControl.loadTypes.actionOnImportButton))
+        templateStructure.RowCurrentSetDefaultForImport()
+        templateStructure.warnAboutDeletionReset()
+        renbeRio.DoImportData(templateStructControl.GetMultiCompanyCode(0))
+
+        Assert.Equal({"POSTED", "ERROR:PtTagID must be filled in", "POSTED"},
+                     {4, 5, 6}.Select(Function(r) excelHelper.ActiveSheetGetCellTextByRef(r, 1)))
+    End Sub
+
 End Class
