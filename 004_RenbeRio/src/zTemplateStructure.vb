@@ -19,6 +19,7 @@ Public Class zTemplateStructure
     Private Const TransDataStartRowDefault As Long = 30
     Private Const DeleteRequest As String = "DELETE"
     Private Const NotSetNumber As Double = -9999
+    Private Const ExcelLastRow As Long = 1048576
 
     Public WelneNex_TagRow As Long = 0
     Public WelneNex_DataStartRow As Long = 0
@@ -208,6 +209,7 @@ Public Class zTemplateStructure
             TagLineRead = False
             SetWelneNexRowNumbers(IsTransaction)
             templateStructControl.SetCellA1(templateID)
+            If changeNumberFormat Then SetTagColumnNumberFormats()
             Return "True"
         End If
 
@@ -275,8 +277,34 @@ Public Class zTemplateStructure
         ' Customised fields from the network ServerSettings.txt edit or copy these tags.
         Dim serverSettings As New zServerSettings
         serverSettings.processUserDefineFields(templateID)
+        If changeNumberFormat Then SetTagColumnNumberFormats()
         Return "True"
     End Function
+
+    ''' <summary>
+    ''' Gives each tag column on the sheet's tag row, from the first data row down, the number format
+    ''' of its tag's data type: text as text (so a code such as 090 keeps its zero), dates in the
+    ''' format a new template's date cell gets, numbers as General (rows are imported from the cells'
+    ''' text, which a fixed-decimals format would round). Yes/no and other columns are left.
+    ''' </summary>
+    Private Sub SetTagColumnNumberFormats()
+        If WelneNex_TagRow <= 0 Then Exit Sub
+        Dim lastCol As Long = excelHelper.FuncGetColNoFromLetter(excelHelper.ActiveSheetGetLastCol(True))
+        Dim opt As New zTagNameOption
+        For c As Long = 1 To lastCol
+            Dim tag As zTag = tagDefinitions.GetTagByName(opt.getTagName(excelHelper.ActiveSheetGetCellTextByRef(WelneNex_TagRow, c), 0), True)
+            If IsNothing(tag) Then Continue For
+            Dim numberFormat As String
+            Select Case tag.DataTypeID
+                Case dataType.tText, dataType.tMemo : numberFormat = "@"
+                Case dataType.tDate, dataType.tDateBlank : numberFormat = "dd MMM yyyy"
+                Case dataType.tDouble, dataType.tInteger, dataType.tCurrency : numberFormat = "General"
+                Case Else : Continue For
+            End Select
+            Dim col As String = excelHelper.FuncGetColumnLetterFromNumber(c)
+            excelHelper.ActiveSheetCellFormatNumber(col & WelneNex_DataStartRow & ":" & col & ExcelLastRow, numberFormat)
+        Next
+    End Sub
 
     ''' <summary>
     ''' Loads the tags of the type a new sheet is made for.

@@ -185,10 +185,19 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property NumberFormat As String
             Get
                 Dim cell As Cell = TopLeft()
-                Return If(cell Is Nothing, "General", cell.NumberFormat)
+                Return If(cell Is Nothing, ws.AreaFormat(Row, Column), cell.NumberFormat)
             End Get
             Set(ByVal f As String)
-                ForEachCell(Sub(cell) cell.NumberFormat = If(f = "", "General", f))
+                If f = "" Then f = "General"
+                If Row = LastRow AndAlso Column = LastCol Then
+                    ForEachCell(Sub(cell) cell.NumberFormat = f)
+                    Return
+                End If
+                ws.FormatAreas.Add(Tuple.Create(Me, f))
+                For Each found As Tuple(Of Integer, Integer, Cell) In StoredCells()
+                    found.Item3.NumberFormat = f
+                    If found.Item3.IsEmpty Then ws.CellStore.Remove(_Worksheet.KeyOf(found.Item1, found.Item2))
+                Next
             End Set
         End Property
 

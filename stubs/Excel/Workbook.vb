@@ -12,7 +12,8 @@
 ' A formula is kept as its text and not calculated: the cell shows nothing. In every field \t, \n,
 ' \r and \\ stand for TAB, line feed, carriage return and backslash. Saving writes all sheets
 ' first, then the cells of each sheet row by row. Cell formats other than the number format
-' (bold, colours, widths, borders, groups) live only in memory.
+' (bold, colours, widths, borders, groups) live only in memory, as does the number format of an
+' area of several cells (a column from a row down) for its cells that stay empty.
 Namespace Microsoft.Office.Interop.Excel
     Public Class Workbooks
         Implements IEnumerable

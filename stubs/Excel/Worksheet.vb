@@ -96,10 +96,21 @@ Namespace Microsoft.Office.Interop.Excel
             Return CInt(key Mod MaxCols) + 1
         End Function
 
+        ''' <summary>
+        ''' Number formats given to areas of more than one cell (e.g. a column from a row down), latest
+        ''' last: as in Excel, a cell written inside one later takes its format. Kept in memory only.
+        ''' </summary>
+        Friend ReadOnly FormatAreas As New List(Of Tuple(Of Range, String))
+
+        Friend Function AreaFormat(ByVal row As Integer, ByVal col As Integer) As String
+            Dim area = FormatAreas.LastOrDefault(Function(a) row >= a.Item1.Row AndAlso row <= a.Item1.LastRow AndAlso col >= a.Item1.Column AndAlso col <= a.Item1.LastCol)
+            Return If(area Is Nothing, "General", area.Item2)
+        End Function
+
         Friend Function CellAt(ByVal row As Integer, ByVal col As Integer, ByVal create As Boolean) As Cell
             Dim c As Cell = Nothing
             If Not CellStore.TryGetValue(KeyOf(row, col), c) AndAlso create Then
-                c = New Cell
+                c = New Cell With {.NumberFormat = AreaFormat(row, col)}
                 CellStore(KeyOf(row, col)) = c
             End If
             Return c

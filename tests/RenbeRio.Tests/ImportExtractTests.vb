@@ -96,4 +96,18 @@ Public Class ImportExtractTests
                      {4, 5, 6}.Select(Function(r) excelHelper.ActiveSheetGetCellTextByRef(r, 1)))
     End Sub
 
+    <Fact>
+    Public Sub Extracted_account_codes_keep_their_leading_zeros()
+        Open("Accounts.txt")
+        templateStructControl.SetCellA1("") ' no template loaded yet, as in a new Excel session
+
+        ' As AddinModule.ButtonExtract loads the sheet, then as the extract writes each record's code.
+        Assert.True(templateStructControl.LoadStructure(zStructureControl.loadTypes.actionOnExtractButton))
+        templateStructure.RowCurrentSetDefaultForImport()
+        templateStructure.RowClearAllBeforeExtract()
+        templateStructure.RowExtractStartProcess()
+        templateStructure.RowExtractTagSet(14, "090", True)
+
+        Assert.Equal("090", excelHelper.ActiveSheetGetCellTextByRef(4, 3))
+    End Sub
 End Class
