@@ -9,7 +9,7 @@ Imports Xunit
 ''' The add-in's main job end to end: a transaction sheet posted to the Xero stand-in by the code the
 ''' Import button reaches once the licence check has let it through (that check always refuses here).
 ''' </summary>
-Public Class PostingTests
+Partial Public Class PostingTests
     Implements IClassFixture(Of XeroStandIn), IDisposable
 
     Private Const SettingsKey As String = "Software\POSTTRANONLINE\Settings"
@@ -41,6 +41,7 @@ Public Class PostingTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        SW_PostAllSilently = False
         templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnImportButton)
         settings.AccountsAppID = "50" ' the default the other add-in tests run with
         Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKey)
@@ -52,23 +53,31 @@ Public Class PostingTests
         Directory.Delete(root, True)
     End Sub
 
-    <Fact>
-    Public Sub A_sales_invoice_sheet_is_posted_to_Xero_and_its_row_marked_POSTED_with_the_number()
-        Dim file As String = Path.Combine(root, "SalesInvoice.txt")
-        IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Workbooks", "SalesInvoice.txt"), file)
+    ''' <summary>Opens a test workbook as Excel does, raising the add-in's workbook events.</summary>
+    Private Sub Open(workbook As String)
+        Dim file As String = Path.Combine(root, workbook)
+        IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Workbooks", workbook), file)
         Dim wb As Excel.Workbook = app.Workbooks.Open(file)
         Dim events As ADXExcelAppEvents = addin.GetContainer().Components.OfType(Of ADXExcelAppEvents)().First()
         events.RaiseWorkbookOpen(wb)
         events.RaiseWorkbookActivate(wb)
+    End Sub
+
+    ''' <summary>Opens a test workbook and gets as far as AddinModule.ButtonImport and RenbeRioClass.DoImportData go, after IsRegisteredImportButton.</summary>
+    Private Sub OpenAndLoad(workbook As String)
+        Open(workbook)
         ' The import warning's "don't show again" code, as ticking it leaves it; A1 setting 13 (silent
         ' mode) on the sheet skips the remaining questions and the closing message.
         dontShowAgainList.Add("XeroTransWarning")
-
-        ' As AddinModule.ButtonImport and RenbeRioClass.DoImportData go, after IsRegisteredImportButton.
         Assert.True(templateStructControl.LoadStructure(zStructureControl.loadTypes.actionOnImportButton))
         templateStructure.RowCurrentSetDefaultForImport()
         templateStructure.warnAboutDeletionReset()
         Assert.True(templateStructControl.connectToAccountsIfNeedBe(templateStructControl.GetMultiCompanyCode(0), False))
+    End Sub
+
+    <Fact>
+    Public Sub A_sales_invoice_sheet_is_posted_to_Xero_and_its_row_marked_POSTED_with_the_number()
+        OpenAndLoad("SalesInvoice.txt")
         Call New xeroTop().DoImportData()
 
         Dim status As String = excelHelper.ActiveSheetGetCellTextByRef(12, 1)

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports AddinExpress.MSO
 Imports Xunit
 
 ''' <summary>
@@ -7,21 +6,6 @@ Imports Xunit
 ''' licence check has let it through, with PostingTests' set-up: one stand-in and one add-in session.
 ''' </summary>
 Partial Public Class PostingTests
-
-    ''' <summary>Opens a test workbook and gets as far as AddinModule.ButtonImport does before DoImportData.</summary>
-    Private Sub OpenAndLoad(workbook As String)
-        Dim file As String = Path.Combine(root, workbook)
-        IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Workbooks", workbook), file)
-        Dim wb As Excel.Workbook = app.Workbooks.Open(file)
-        Dim events As ADXExcelAppEvents = addin.GetContainer().Components.OfType(Of ADXExcelAppEvents)().First()
-        events.RaiseWorkbookOpen(wb)
-        events.RaiseWorkbookActivate(wb)
-        dontShowAgainList.Add("XeroTransWarning")
-        Assert.True(templateStructControl.LoadStructure(zStructureControl.loadTypes.actionOnImportButton))
-        templateStructure.RowCurrentSetDefaultForImport()
-        templateStructure.warnAboutDeletionReset()
-        Assert.True(templateStructControl.connectToAccountsIfNeedBe(templateStructControl.GetMultiCompanyCode(0), False))
-    End Sub
 
     <Fact>
     Public Sub Lines_sharing_type_contact_date_and_reference_post_as_one_invoice_with_THStatus_on_the_lines()
