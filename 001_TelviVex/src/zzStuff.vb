@@ -255,8 +255,9 @@ Public Class zzStuff
             End If
         End Function
 
-        ' In place: "code,name" becomes "code".
+        ' In place: "code,name" becomes "code"; Nothing becomes "".
         Public Sub ExtractCodeIfNeedBe(ByRef s As String, Optional ByVal Delimiter As String = ",")
+            If s Is Nothing Then s = ""
             If InStr(s, Delimiter) > 0 Then s = Trim(ExtractCode(s, False, Delimiter))
         End Sub
 

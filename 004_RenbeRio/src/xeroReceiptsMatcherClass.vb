@@ -48,7 +48,7 @@ Public Class xeroReceiptsMatcherClass
             Dim noNameOk As Boolean = True
             Dim err2 As String = ""
             ' Only bank accounts pass this filter; on failure suggestname is put into the message.
-            If Not xeroOnLine.curDB.account.validate(bankAccountCode, xeroAccountCached.account_FilterType.BankAcOnly, suggestname, True, "BANK") Then
+            If Not xeroOnLine.curDB.account.validate(bankAccountCode, xeroAccountCached.account_FilterType.BankAcOnly, suggestname, False, "BANK") Then
                 MsgBox("Invalid Payment/Bank Account:" & suggestname, MsgBoxStyle.Critical, ApplicationName)
                 Return False
             End If

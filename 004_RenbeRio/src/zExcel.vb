@@ -333,6 +333,7 @@ Public Class zExcel
 
 #Region "Selection and addresses"
     Public Sub ActiveSheetSelectCellRange(ByVal rangeRef As String)
+        If rangeRef = "" Then Exit Sub ' LastCellRef of a tag without a header cell
         CellRange(rangeRef).Select()
     End Sub
 
