@@ -442,6 +442,9 @@ Public Class xeroImport_TransReceipts
 
                                 objLine.TLRcRef = Last_TLRcRef
                             Case 13 ' "TLRcDetails"
+                                ' Tag 13 is also the match column the extract fills and the checks
+                                ' name (TLRcMatch); it matches unless a TLMatch column gave a value.
+                                If objLine.TLMatch = "" Then objLine.TLMatch = CType(value, String)
                                 ' On an evaluation licence the details text is always replaced.
                                 ' Otherwise a missing cell falls back to the default text.
                                 If ApplEvalToLine Then
