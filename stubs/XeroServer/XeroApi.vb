@@ -734,8 +734,20 @@ Module XeroApi
 
 #Region "Helpers"
     Function Envelope(coll As String, list As JArray) As JObject
+        If coll = "Contacts" Then
+            For Each c As JObject In list
+                ApiShape(c, "Addresses", "AddressType", {"STREET", "POBOX"})
+                ApiShape(c, "Phones", "PhoneType", {"DDI", "DEFAULT", "FAX", "MOBILE"})
+            Next
+        End If
         Return New JObject From {{"Id", NewId()}, {"Status", "OK"}, {"ProviderName", "XeroServer stand-in"}, {"DateTimeUTC", Stamp()}, {coll, list}}
     End Function
+
+    ' The API answers every contact with one entry of each type, in its order; a type the contact has none of is blank.
+    Sub ApiShape(c As JObject, listName As String, typeField As String, types As String())
+        Dim have = Arr(c(listName))
+        c(listName) = New JArray(types.Select(Function(ty) If(have.FirstOrDefault(Function(e) Same(e(typeField), ty)), New JObject From {{typeField, ty}})))
+    End Sub
 
     ' The 400 body the add-in reads: Message and Elements[].ValidationErrors[].Message.
     Function Fault(type As String, message As String, elements As JArray) As JObject
