@@ -23,15 +23,11 @@ Partial Public Class PostingTests
         xero = fixture
         Directory.CreateDirectory(root)
         ' The settings start-up reads: the Xero add-in (AppID 0) and the stand-in's address.
-        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKey)
-            For Each setting In {"AppID=0", "XeroServer=" & xero.Url}
-                Dim name As String = setting.Split("="c)(0)
-                saved(name) = key.GetValue(name)
-                key.SetValue(name, setting.Substring(name.Length + 1))
-            Next
-        End Using
+        SetSetting("AppID", "0")
+        SetSetting("XeroServer", xero.Url)
         renbeRio.initialisation_setIdentity("")
         Assert.True(renbeRio.initialisation_secondStage(root))
+        Global.RenbeRio.Globals.xeroOnLine.CloseDatabaseALL() ' no company open yet, as at Excel's start
         ' The licence object as start-up's warmUpServer creates it, before any licence is read.
         registrationV2 = New zRegistrationV2(settings.NetWorkDirectory, "WELNENEX", settings.settingsRegNameAll, ApplicationName)
         settings.LocalTagsDirectory = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RenbeRio_0_Tags")
@@ -42,6 +38,8 @@ Partial Public Class PostingTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         SW_PostAllSilently = False
+        dontShowAgainList.Clear()
+        xeroReceiptsMatcher = Nothing
         templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnImportButton)
         settings.AccountsAppID = "50" ' the default the other add-in tests run with
         Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKey)
@@ -53,14 +51,31 @@ Partial Public Class PostingTests
         Directory.Delete(root, True)
     End Sub
 
-    ''' <summary>Opens a test workbook as Excel does, raising the add-in's workbook events.</summary>
-    Private Sub Open(workbook As String)
+    ''' <summary>Sets a value in the settings key; Dispose puts the one before back.</summary>
+    Private Sub SetSetting(name As String, value As String)
+        Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKey)
+            If Not saved.ContainsKey(name) Then saved(name) = key.GetValue(name)
+            key.SetValue(name, value)
+        End Using
+    End Sub
+
+    ''' <summary>Opens a copy of a test workbook as Excel does, raising the add-in's workbook events.</summary>
+    Private Function Open(workbook As String) As Excel.Worksheet
         Dim file As String = Path.Combine(root, workbook)
         IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Workbooks", workbook), file)
         Dim wb As Excel.Workbook = app.Workbooks.Open(file)
         Dim events As ADXExcelAppEvents = addin.GetContainer().Components.OfType(Of ADXExcelAppEvents)().First()
         events.RaiseWorkbookOpen(wb)
         events.RaiseWorkbookActivate(wb)
+        Return CType(wb.ActiveSheet, Excel.Worksheet)
+    End Function
+
+    ''' <summary>Loads the sheet's structure for the job and opens its company, as the buttons do after their licence check.</summary>
+    Private Sub Load(job As zStructureControl.loadTypes)
+        Assert.True(templateStructControl.LoadStructure(job))
+        templateStructure.RowCurrentSetDefaultForImport()
+        templateStructure.warnAboutDeletionReset()
+        Assert.True(templateStructControl.connectToAccountsIfNeedBe(templateStructControl.GetMultiCompanyCode(0), False))
     End Sub
 
     ''' <summary>Opens a test workbook and gets as far as AddinModule.ButtonImport and RenbeRioClass.DoImportData go, after IsRegisteredImportButton.</summary>
@@ -69,10 +84,7 @@ Partial Public Class PostingTests
         ' The import warning's "don't show again" code, as ticking it leaves it; A1 setting 13 (silent
         ' mode) on the sheet skips the remaining questions and the closing message.
         dontShowAgainList.Add("XeroTransWarning")
-        Assert.True(templateStructControl.LoadStructure(zStructureControl.loadTypes.actionOnImportButton))
-        templateStructure.RowCurrentSetDefaultForImport()
-        templateStructure.warnAboutDeletionReset()
-        Assert.True(templateStructControl.connectToAccountsIfNeedBe(templateStructControl.GetMultiCompanyCode(0), False))
+        Load(zStructureControl.loadTypes.actionOnImportButton)
     End Sub
 
     <Fact>

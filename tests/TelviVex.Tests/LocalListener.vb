@@ -44,6 +44,22 @@ Public Class LocalListener
         probe.Stop()
     End Function
 
+    ''' <summary>Starts a stand-in server of the build (port, then data folder) and waits until it listens.</summary>
+    Public Shared Function StartServer(exe As String, port As Integer, folder As String) As Process
+        StartServer = Process.Start(New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, exe), port & " """ & folder & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        StartServer.BeginOutputReadLine()
+        For i = 1 To 100
+            Try
+                Using c As New Sockets.TcpClient("127.0.0.1", port)
+                    Exit For
+                End Using
+            Catch ex As Sockets.SocketException
+                Thread.Sleep(100)
+            End Try
+        Next
+    End Function
+
     Public Sub Answer(status As Integer, body As String, ParamArray headerPairs As String())
         Dim r As New Reply With {.Status = status, .Body = body}
         For i = 0 To headerPairs.Length - 2 Step 2

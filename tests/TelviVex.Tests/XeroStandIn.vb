@@ -22,18 +22,7 @@ Public Class XeroStandIn
         Environment.SetEnvironmentVariable("PATH", Path.Combine(bin, "browser") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
         Dim port As Integer = LocalListener.FreePort()
         Url = "http://127.0.0.1:" & port
-        server = Process.Start(New ProcessStartInfo(Path.Combine(bin, "XeroServer.exe"), port & " """ & Path.Combine(folder, "store") & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True})
-        server.BeginOutputReadLine()
-        For i = 1 To 100
-            Try
-                Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
-                    Exit For
-                End Using
-            Catch ex As Net.Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        server = LocalListener.StartServer("XeroServer.exe", port, Path.Combine(folder, "store"))
     End Sub
 
     ''' <summary>
