@@ -36,8 +36,13 @@ Public Module globals
     Public xeroServer As String = ""
 
     Public Function xeroServerURL(url As String) As String
-        If xeroServer = "" Then Return url
-        Return Text.RegularExpressions.Regex.Replace(url, "^\w+://[^/]+", xeroServer.TrimEnd("/"c))
+        Return serverURL(url, xeroServer)
+    End Function
+
+    ''' <summary>The url with server's scheme and host in place of its own; a blank server keeps them.</summary>
+    Public Function serverURL(url As String, server As String) As String
+        If server = "" Then Return url
+        Return Text.RegularExpressions.Regex.Replace(url, "^\w+://[^/]+", server.TrimEnd("/"c))
     End Function
 
     ' The app's keys as registered with Xero go here.

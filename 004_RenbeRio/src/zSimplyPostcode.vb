@@ -95,8 +95,7 @@ Public Class zSimplyPostcode
         General_errormessage = ""
         ' The PostcodeServer setting (e.g. http://127.0.0.1:5591), beside XeroServer, replaces the service's scheme and host.
         Dim server As String = Tools.Registry.getLocalUser("Software\" & settings.settingsInRegistery & "\Settings", "PostcodeServer", "")
-        Dim url As String = If(server = "", ServiceURL, System.Text.RegularExpressions.Regex.Replace(ServiceURL, "^\w+://[^/]+", server.TrimEnd("/"c)))
-        Dim reply As String = Tools.Internet.GetURL(url & query, 30)
+        Dim reply As String = Tools.Internet.GetURL(serverURL(ServiceURL, server) & query, 30)
         If reply = "" Or reply = "TimeOut" Then
             General_errormessage = "No reply from the postcode service"
             Return Nothing

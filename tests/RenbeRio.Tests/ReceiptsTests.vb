@@ -58,8 +58,7 @@ Partial Public Class PostingTests
     Public Sub An_extracted_receipts_sheet_pays_the_invoice_it_lists()
         ' An outstanding sales invoice, posted as PostingTests does.
         PostReceiptsSilently()
-        Open("SalesInvoice.txt")
-        Load(zStructureControl.loadTypes.actionOnImportButton)
+        OpenAndLoad("SalesInvoice.txt")
         Call New xeroTop().DoImportData()
         Dim number As String = excelHelper.ActiveSheetGetCellTextByRef(12, 1).Substring(7)
         templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnImportButton)
