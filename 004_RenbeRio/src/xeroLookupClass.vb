@@ -734,7 +734,7 @@ headerDataNotReadIn:
             Dim CurCompany As String = ""
             Dim KeepOnHeader As Boolean = False
             Dim addressTagsOnHeader As Boolean = sheetSettings.GetSettingByRangeWithConversion("A23", False)
-            Dim addressTagsOnTRans As Boolean = sheetSettings.GetSettingByRangeWithConversion("A23", False)
+            Dim addressTagsOnTRans As Boolean = sheetSettings.GetSettingByRangeWithConversion("A24", False)
             ' Each tag name picks the tag IDs for company, three address lines, town, county and
             ' country. The "...PostalCode^" names use header tags read together with their values;
             ' the "...PostZip^" names use the current row after the tag row is reloaded.

@@ -456,7 +456,8 @@ Public Class zSettings
                             Tools.logs.debugPrintLine("initialise", "Start  Install", Globals.settings.LocalWokingDirectory & "\WelneNexDonkey.exe", "/upgrade")
                             ' The upgrade helper is started from LocalWokingDirectory with
                             ' /upgrade and runs separately; initialise does not wait for it or
-                            ' update LastInstallDate here.
+                            ' update LastInstallDate here. It finds the installer's folder under NetworkDirectory.
+                            Tools.Registry.SaveLocalUser("Software\" & settingsInRegistery & "\Settings", "NetworkDirectory", NetWorkDirectory)
                             System.Diagnostics.Process.Start(Globals.settings.LocalWokingDirectory & "\WelneNexDonkey.exe", "/upgrade")
 
                         End If

@@ -16,6 +16,7 @@ Module ExcelHost
     Private events As ADXExcelAppEvents
     Private ReadOnly buttons As New Queue(Of String)
     Private WithEvents clicker As New System.Windows.Forms.Timer With {.Interval = PauseMs}
+    Private WithEvents enabler As New System.Windows.Forms.Timer With {.Interval = 200}
 
     <STAThread>
     Sub Main(ByVal args As String())
@@ -50,6 +51,7 @@ Module ExcelHost
         events.RaiseSheetActivate(book.ActiveSheet)
 
         clicker.Start()
+        enabler.Start()
         Application.Run()
 
         book.SaveAs(path)
@@ -57,6 +59,21 @@ Module ExcelHost
         app.Quit()
         ' The add-in's background threads (licence warm-up, cache writes) end with Excel.
         Environment.Exit(0)
+    End Sub
+
+    ''' <summary>
+    ''' Windows enables the windows a dialog disabled however the dialog ends; Mono's ShowDialog does so only when it ends
+    ''' with a DialogResult, and the add-in's dialogs end by hiding. So, as Windows would, once no enabled dialog of this
+    ''' thread shows, the dialog the ended one covered is enabled again, or, with none left, every window (a message box of
+    ''' another thread too, on its own thread).
+    ''' </summary>
+    Private Sub enabler_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles enabler.Tick
+        Dim forms As List(Of Form) = Application.OpenForms.Cast(Of Form)().ToList()
+        Dim dialogs As List(Of Form) = forms.Where(Function(f) f.Visible AndAlso f.Modal AndAlso Not f.InvokeRequired).ToList()
+        If dialogs.Any(Function(f) f.Enabled) Then Return
+        For Each f As Form In If(dialogs.Count > 0, {dialogs.Last()}, forms.Where(Function(x) Not x.Enabled).ToArray())
+            f.BeginInvoke(New MethodInvoker(Sub() f.Enabled = True))
+        Next
     End Sub
 
     ''' <summary>Clicks the next named button; once none is left, ends the message loop.</summary>

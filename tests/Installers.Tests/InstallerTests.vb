@@ -129,7 +129,9 @@ Public Class InstallerTests
         Dim settingsKey As String = Path.Combine(home, ".mono", "registry", "CurrentUser", "software", "posttranonline")
 
         RunDonkeyAndChoose(app, home, "Home")
-        Assert.Contains("/fromInstall", File.ReadAllText(Path.Combine(app, "GardetiaUpgradeManager.log")))
+        ' 003 starts the upgrade manager without waiting for it and ends.
+        Dim log As String = Path.Combine(app, "GardetiaUpgradeManager.log")
+        Assert.True(Threading.SpinWait.SpinUntil(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("/fromInstall"), 30000))
         Assert.True(Directory.Exists(settingsKey))
 
         RunDonkeyAndChoose(app, home, "Home Down Down")
@@ -146,13 +148,6 @@ Public Class InstallerTests
             Xdotool("search --sync --onlyvisible --name ""Install WelneNex Online""")
             Xdotool("key Return")
             Assert.True(p.WaitForExit(30000))
-        End Using
-    End Sub
-
-    Private Sub Xdotool(args As String)
-        Threading.Thread.Sleep(1000)
-        Using x As Process = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Assert.True(x.WaitForExit(30000))
         End Using
     End Sub
 End Class

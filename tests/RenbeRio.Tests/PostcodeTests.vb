@@ -14,9 +14,8 @@ Partial Public Class PostingTests
     Private ticks As Integer
     Private listed As String()
 
-    <Fact>
-    Public Sub A_typed_postcode_lists_its_addresses_and_the_chosen_one_fills_the_contact_cells_an_unknown_one_gets_the_service_error()
-        ' The stand-in on a free port, its data folder holding this test's addresses.
+    ''' <summary>Runs a lookup with the stand-in on a free port, its data folder holding this test's addresses, and the data key saved.</summary>
+    Private Sub WithPostcodeServer(lookup As Action)
         Dim folder As String = Path.Combine(root, "postcodes")
         Directory.CreateDirectory(folder)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Postcodes", "addresses.json"), Path.Combine(folder, "addresses.json"))
@@ -27,6 +26,21 @@ Partial Public Class PostingTests
                 ' The data key as the Setup window's OK saves it.
                 settings.globalSettings.setSimply_DataKey(DataKey)
                 settings.globalSettings.save()
+                lookup()
+            Finally
+                chooser.Dispose()
+                templateStructControl.doneJob(zStructureControl.doneJobTypes.doLookup)
+                settings.globalSettings.setSimply_DataKey("")
+                server.Kill()
+                server.WaitForExit()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub A_typed_postcode_lists_its_addresses_and_the_chosen_one_fills_the_contact_cells_an_unknown_one_gets_the_service_error()
+        WithPostcodeServer(
+            Sub()
                 Dim sheet As Excel.Worksheet = Open("Contacts.txt")
                 sheet.Cells(4, 9).Value = "yo22 4dg"
 
@@ -46,14 +60,29 @@ Partial Public Class PostingTests
                 Assert.Equal("Postcode not found: ZZ9 9ZZ", search.General_errormessage)
                 Assert.False(search.GetFullAddressToList("NO-SUCH-KEY", "YO22 4DG", New ListBox))
                 Assert.Equal("Data key not recognised: NO-SUCH-KEY", search.General_errormessage)
-            Finally
-                chooser.Dispose()
-                templateStructControl.doneJob(zStructureControl.doneJobTypes.doLookup)
-                settings.globalSettings.setSimply_DataKey("")
-                server.Kill()
-                server.WaitForExit()
-            End Try
-        End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub A_header_postcode_writes_the_company_into_the_name_or_else_the_attention_as_the_sheet_settings_say()
+        WithPostcodeServer(
+            Sub()
+                Dim sheet As Excel.Worksheet = Open("InvoiceAddress.txt")
+                ' Settings A23 "Write Company name into Name" and A24 "else ... into AttentionTo", then the name and attention cells.
+                For Each expected In {({True, False, "Bayside Wholesale Ltd", ""}), ({False, True, "", "Bayside Wholesale Ltd"}), ({False, False, "", ""})}
+                    ' As the Setup window's OK saves the two ticks.
+                    sheetSettings.SettingSaveToSheet("A23", expected(0), "", zSheetSettings.dataType.CheckBox)
+                    sheetSettings.SettingSaveToSheet("A24", expected(1), "", zSheetSettings.dataType.CheckBox)
+                    For Each r In {4, 5, 6}
+                        sheet.Cells(r, 3).Value = ""
+                    Next
+                    ' As DoLookupOnHeader and DoLookupOnTag go for the header postcode cell, after openCompanyAndReg.
+                    Assert.True(templateStructControl.LoadStructure(zStructureControl.loadTypes.loadStructureIfNeeedBe))
+                    chooser.Start()
+                    Assert.Equal("YO22 4DG", xeroLookup.SearchForAddress(3, 3, False, "yo22 4dg", "CoPostalCode^", True))
+                    Assert.Equal({"The Old Mill", CStr(expected(2)), CStr(expected(3))}, {6, 4, 5}.Select(Function(r) excelHelper.ActiveSheetGetCellTextByRef(r, 3)))
+                Next
+            End Sub)
     End Sub
 
     Private Sub chooser_Tick(sender As Object, e As EventArgs) Handles chooser.Tick
