@@ -53,6 +53,8 @@ Public Class xeroContactGroup
     Public Function copyToClipBoard() As Boolean
         'Write details from recList to Clipboard
 
+        Dim copied As Boolean = True
+
         Try
 
             ' If the service read fails, both indexes are left empty and only the header line is
@@ -80,15 +82,17 @@ Public Class xeroContactGroup
             MsgBox("Data is on Clipboard", vbInformation, ApplicationName)
 
         Catch ex As Exception
-            'Do nothing
+            copied = False
+            Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, vbExclamation, ApplicationName)
         End Try
 
         ' Repeated outside Try so the cursor is restored even when an exception skipped the
         ' earlier call.
         Tools.Visual.HourGlass(False)
 
-        ' True is returned whether or not the copy worked.
-        Return True
+        ' False is returned when the copy did not work.
+        Return copied
     End Function
 
     Public Function GetCount() As Integer
