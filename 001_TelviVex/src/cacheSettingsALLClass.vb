@@ -106,13 +106,19 @@ Public Class cacheSettingsALLClass
             .Add("10 secs")
             .Add("30 secs")
             .Add("1 min")
+            .Add("5 mins")
             .Add("15 mins")
             .Add("2 hrs")
             .Add("1 day")
             .Add("Never")
         End With
 
+        Dim isNewRec As Boolean = IsNothing(settings.objs.Find(Function(r) r.ObjectName = ObjName))
         Dim age As Long = getcacheRefreshSecs(ObjName)
+        If isNewRec Then
+            getRec(ObjName).cacheRefreshSecs = defaultRefreshSecs
+            age = defaultRefreshSecs
+        End If
         combo.Text = ageToText(age)
     End Function
 
