@@ -32,6 +32,7 @@ Public Class cacheSettingsCompanyClass
         Dim cod As String = OLDCode
         If OLDCode_ <> "" Then
             OLDCode = OLDCode_
+            cod = OLDCode_
         End If
         ' For company code "ABC" the path is cacheFolder\ABC_cacheSettings.json.
         Return cacheFolder & "\" & cod & "_cacheSettings.json"
@@ -61,7 +62,7 @@ Public Class cacheSettingsCompanyClass
     Public Function loadIfNeedBe(Optional OLDCode_ As String = "")
         If Not readIn Then
             Dim txt As String = ""
-            Tools.file.ReadFileToText(getCacheSettingFilename(), txt)
+            Tools.file.ReadFileToText(getCacheSettingFilename(OLDCode_), txt)
             If txt <> "" Then
                 settings = JsonConvert.DeserializeObject(Of settingsClass)(txt)
             End If
