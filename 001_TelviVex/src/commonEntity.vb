@@ -236,112 +236,112 @@ Public Class commonEntity
         Do
             LoadRecsIfNeedBe(False)
 
-            Dim fx As New frmDisplayList3Col
-            Call fx.Initialise("Xero", "")
-            fx.ListViewBox.Items.Clear()
+            Using fx As New frmDisplayList3Col
+                Call fx.Initialise("Xero", "")
+                fx.ListViewBox.Items.Clear()
 
-            Dim lstItem As ListViewItem
+                Dim lstItem As ListViewItem
 
-            If TyedSoFar <> "" Then
-                Dim FirstLetter = Left(TyedSoFar, 1)
-                If Asc(FirstLetter) > 58 And Search_CodeIsANumber Then
-                    doNameSearch = True
-                End If
-            End If
-
-            ' This runs inside the loop, so once name search is allowed the first-character check
-            ' above has no effect.
-            If Search_AllowNameSearch = True Then doNameSearch = True
-
-            Dim nameStr As String = ""
-            Dim DispStr As String = ""
-            Dim count As Long = 0
-            Dim retCode As String = ""
-
-            ' Key matching is a case-insensitive prefix test. For example, "ab" gives len1 = 2 and
-            ' SearchF = "AB", so key "Abc" matches because Left("ABC", 2) = "AB".
-            Dim len1 As Integer = Len(TyedSoFar)
-            Dim SearchF = UCase(TyedSoFar)
-            For Each el As KeyValuePair(Of String, recordClass) In recListCode
-                Dim SearchAgainst = ""
-                If el.Key <> "" Then
-                    If Search_BasedOnNameElseDetail Then
-                        DispStr = el.Value.detail
-                    Else
-                        DispStr = el.Value.name
+                If TyedSoFar <> "" Then
+                    Dim FirstLetter = Left(TyedSoFar, 1)
+                    If Asc(FirstLetter) > 58 And Search_CodeIsANumber Then
+                        doNameSearch = True
                     End If
+                End If
 
-                    Dim inclThisOne As Boolean = False
-                    If IncludeAll = True Then
-                        inclThisOne = True
-                    Else
-                        If doNameSearch Then
-                            ' In name mode a record also qualifies when its displayed text
-                            ' contains the typed text anywhere, not just at the start.
-                            If Left(UCase(el.Key), len1) = SearchF Or UCase(DispStr).Contains(SearchF) Then
-                                inclThisOne = True
-                            End If
+                ' This runs inside the loop, so once name search is allowed the first-character check
+                ' above has no effect.
+                If Search_AllowNameSearch = True Then doNameSearch = True
+
+                Dim nameStr As String = ""
+                Dim DispStr As String = ""
+                Dim count As Long = 0
+                Dim retCode As String = ""
+
+                ' Key matching is a case-insensitive prefix test. For example, "ab" gives len1 = 2 and
+                ' SearchF = "AB", so key "Abc" matches because Left("ABC", 2) = "AB".
+                Dim len1 As Integer = Len(TyedSoFar)
+                Dim SearchF = UCase(TyedSoFar)
+                For Each el As KeyValuePair(Of String, recordClass) In recListCode
+                    Dim SearchAgainst = ""
+                    If el.Key <> "" Then
+                        If Search_BasedOnNameElseDetail Then
+                            DispStr = el.Value.detail
                         Else
-                            If Left(UCase(el.Key), len1) = SearchF Then
-                                inclThisOne = True
+                            DispStr = el.Value.name
+                        End If
+
+                        Dim inclThisOne As Boolean = False
+                        If IncludeAll = True Then
+                            inclThisOne = True
+                        Else
+                            If doNameSearch Then
+                                ' In name mode a record also qualifies when its displayed text
+                                ' contains the typed text anywhere, not just at the start.
+                                If Left(UCase(el.Key), len1) = SearchF Or UCase(DispStr).Contains(SearchF) Then
+                                    inclThisOne = True
+                                End If
+                            Else
+                                If Left(UCase(el.Key), len1) = SearchF Then
+                                    inclThisOne = True
+                                End If
+                            End If
+                        End If
+
+                        If inclThisOne = True Then
+                            ' The first match is preselected in the list and also kept as retCode for
+                            ' the single-match return.
+                            If count = 0 Then retCode = el.Key
+                            lstItem = New ListViewItem
+                            lstItem.Text = el.Key
+                            If count = 0 Then lstItem.Selected = True
+                            lstItem.SubItems.Add(DispStr)
+                            fx.ListViewBox.Items.Add(lstItem)
+                            count = count + 1
+                        Else
+                            ' This early exit assumes matching keys are enumerated next to each other.
+                            If doNameSearch = False Then  '...if we haven't found it, and we are only searching for codes, 
+                                '               then as the codes are sorted alphabetically, we don't need to continue...
+                                If count > 0 Then
+                                    Exit For
+                                End If
                             End If
                         End If
                     End If
+                Next
 
-                    If inclThisOne = True Then
-                        ' The first match is preselected in the list and also kept as retCode for
-                        ' the single-match return.
-                        If count = 0 Then retCode = el.Key
-                        lstItem = New ListViewItem
-                        lstItem.Text = el.Key
-                        If count = 0 Then lstItem.Selected = True
-                        lstItem.SubItems.Add(DispStr)
-                        fx.ListViewBox.Items.Add(lstItem)
-                        count = count + 1
+                If count = 1 Then
+                    If andReturnCommaName Then
+                        retval = retCode & ", " & getNameByCode(retCode)
                     Else
-                        ' This early exit assumes matching keys are enumerated next to each other.
-                        If doNameSearch = False Then  '...if we haven't found it, and we are only searching for codes, 
-                            '               then as the codes are sorted alphabetically, we don't need to continue...
-                            If count > 0 Then
-                                Exit For
-                            End If
-                        End If
-                    End If
-                End If
-            Next
-
-            If count = 1 Then
-                If andReturnCommaName Then
-                    retval = retCode & ", " & getNameByCode(retCode)
-                Else
-                    retval = retCode
-                End If
-                Exit Do
-            ElseIf count > 0 Then
-                fx.Text = WindowTitle
-                fx.SetColWidth(0, "", Search_Col1_width)
-                fx.SetColWidth(1, "", Search_Col2_width)
-                fx.SetColWidth(2, "", Search_Col3_width)
-                fx.enableRefresh()
-                Dim dr = fx.ShowDialog()
-                ' After a refresh the loop continues instead of exiting, so the next pass calls
-                ' LoadRecsIfNeedBe on emptied dictionaries.
-                If fx.retRefresh = True Then
-                    ResetAllCache()
-                Else
-                    If fx.retOk Then
-                        retval = fx.ret_Code
-                        If andReturnCommaName Then
-                            retval = retval & ", " & getNameByCode(retval)
-                        End If
+                        retval = retCode
                     End If
                     Exit Do
+                ElseIf count > 0 Then
+                    fx.Text = WindowTitle
+                    fx.SetColWidth(0, "", Search_Col1_width)
+                    fx.SetColWidth(1, "", Search_Col2_width)
+                    fx.SetColWidth(2, "", Search_Col3_width)
+                    fx.enableRefresh()
+                    Dim dr = fx.ShowDialog()
+                    ' After a refresh the loop continues instead of exiting, so the next pass calls
+                    ' LoadRecsIfNeedBe on emptied dictionaries.
+                    If fx.retRefresh = True Then
+                        ResetAllCache()
+                    Else
+                        If fx.retOk Then
+                            retval = fx.ret_Code
+                            If andReturnCommaName Then
+                                retval = retval & ", " & getNameByCode(retval)
+                            End If
+                        End If
+                        Exit Do
+                    End If
+                Else
+                    Exit Do
                 End If
-            Else
-                Exit Do
-            End If
 
-            fx = Nothing
+            End Using
         Loop
 
         Return retval
@@ -429,7 +429,7 @@ Public Class commonEntity
             Return False
         End If
 
-        If ShouldWeSkip_LoadRecsIfNeedBe_CauseJustBeenCalled() Then
+        If ShouldWeSkip_LoadRecsIfNeedBe_CauseJustBeenCalled() And listRead Then
             Return True
         End If
 
