@@ -75,7 +75,6 @@ Public Class frmCacheSettings
             .loadComboBox(catUpdateCombo, "TrackingCategories", 15 * 60)
             .loadComboBox(grpUpdateCombo, "ContactGroups", 15 * 60)
             .loadComboBox(docUpdateCombo, "BrandingThemes", 15 * 60)
-            LoadingCombo = False
             ' A stored mode of 1 selects the full-list-with-quantities entry; any other value
             ' selects the faster changes-only entry.
             If .settings.productRefreshMode_Qty = 1 Then
@@ -83,6 +82,7 @@ Public Class frmCacheSettings
             Else
                 itemRefreshModeComboBox.Text = "No Qty - Refresh Product changes - Qty not shown FASTER"
             End If
+            LoadingCombo = False
         End With
         LabelAPICallLeft.Text = xeroOnLine.getAPIusageDetails("CACHCE_WINDOW")
         On Error Resume Next
@@ -200,20 +200,24 @@ Public Class frmCacheSettings
             If olecode = current_OLECode And Not IsNothing(xeroOnLine.curDB.cacheSettings) Then
                 With xeroOnLine.curDB.cacheSettings
                     .loadIfNeedBe(getSelectedOLEcode())
-                    For Each ob In .settings.objs
-                        ' Each stored entry supplies the last write time, the type key and the
-                        ' record count saved with it.
-                        UpdateDate(ob.LastUpdated, ob.ObjectName, ob.count)
-                    Next
+                    If Not IsNothing(.settings.objs) Then
+                        For Each ob In .settings.objs
+                            ' Each stored entry supplies the last write time, the type key and the
+                            ' record count saved with it.
+                            UpdateDate(ob.LastUpdated, ob.ObjectName, ob.count)
+                        Next
+                    End If
                 End With
 
             Else
                 Dim a As New cacheSettingsCompanyClass(olecode)
                 With a
                     .loadIfNeedBe(olecode)
-                    For Each ob In .settings.objs
-                        UpdateDate(ob.LastUpdated, ob.ObjectName, ob.count)
-                    Next
+                    If Not IsNothing(.settings.objs) Then
+                        For Each ob In .settings.objs
+                            UpdateDate(ob.LastUpdated, ob.ObjectName, ob.count)
+                        Next
+                    End If
                 End With
 
             End If
@@ -235,13 +239,14 @@ Public Class frmCacheSettings
     End Sub
 
     Private Sub DisplayGLwarning(Optional ByVal txt As String = "")
-        ' The warning text depends only on the displayAccountWarning flag in the global settings;
-        ' an empty string hides the message.
+        ' The warning text depends on the displayAccountWarning flag in the global settings, with
+        ' any txt passed appended; an empty string hides the message.
         If xeroOnLine.cacheSettingsALL.settings.displayAccountWarning Then
             LabelAccountWarning.Text = "Some of your GL Accounts have no account numbers assigned to them in Xero.  WelneNex automatically assigns the number based on the Xero ID. e.g '43470d'"
         Else
             LabelAccountWarning.Text = ""
         End If
+        If txt <> "" Then LabelAccountWarning.Text = Trim(LabelAccountWarning.Text & " " & txt)
     End Sub
 
     ''' <summary>
@@ -331,6 +336,7 @@ Public Class frmCacheSettings
         ' the button enabled.
         ButtonRefreshAll.Enabled = False
         xeroOnLine.xeroConnection.LogCacheDirectory = False
+        LogCacheDirectory = False
     End Sub
 
     ''' <summary>
@@ -477,6 +483,7 @@ Public Class frmCacheSettings
     Sub updateCacheDetails()
         Try
             Dim olecode = getSelectedOLEcode()
+            If olecode <> current_OLECode Then Exit Try
             If IsNothing(xeroOnLine.curDB.cacheSettings) Then
                 xeroOnLine.curDB.cacheSettings = New cacheSettingsCompanyClass(olecode)
             End If
@@ -540,7 +547,7 @@ Public Class frmCacheSettings
         xeroOnLine.cacheSettingsALL.UpdateComboChange("BrandingThemes", docUpdateCombo)
     End Sub
 
-    Private Sub itemRefreshModeComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub itemRefreshModeComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles itemRefreshModeComboBox.SelectedIndexChanged
         If LoadingCombo = True Then Exit Sub
         xeroOnLine.cacheSettingsALL.UpdateComboChange_StockRefresh(itemRefreshModeComboBox)
     End Sub
@@ -669,7 +676,7 @@ Public Class frmCacheSettings
 
 
             ' Only the form's flag is set here. It reaches the connection at the next Refresh
-            ' Selected run from this form, and the form does not reset it afterwards.
+            ' Selected run from this form, which resets it afterwards.
             LogCacheDirectory = True
         End If
     End Sub
