@@ -26,6 +26,8 @@ Public Class frmCompanySelection
         Dim mainC As ListView.SelectedListViewItemCollection = CompanyListView.SelectedItems
         Dim curr As ListViewItem
 
+        If mainC.Count = 0 Then Exit Sub
+
         For Each curr In mainC
 
             ret_CopmanyCode = curr.SubItems(0).Text
