@@ -73,7 +73,7 @@ Public Class frmDisplayList3Col
     End Sub
 
     Private Sub ListViewBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListViewBox.SelectedIndexChanged
-        Button1.Enabled = True
+        Button1.Enabled = (ListViewBox.SelectedItems.Count > 0)
     End Sub
 
     ''' <summary>
