@@ -77,8 +77,6 @@ Public Class frmQboCacheSettings
         cache.loadComboBox(grpUpdateCombo, "ContactGroups", 900)
         cache.loadComboBox(docUpdateCombo, "BrandingThemes", 900)
 
-        LoadingCombo = False
-
         ' Only a stored value of 1 selects the whole-list mode; 0 or any other value falls back to
         ' the changes-only mode.
         If cache.settings.productRefreshMode_Qty = 1 Then
@@ -86,6 +84,7 @@ Public Class frmQboCacheSettings
         Else
             itemRefreshModeComboBox.Text = "No Qty - Refresh Product changes - Qty not shown FASTER"
         End If
+        LoadingCombo = False
 
         cache = Nothing
 
@@ -228,9 +227,11 @@ Public Class frmQboCacheSettings
             If (coCode = current_OLECode) And Not IsNothing(xeroOnLine.curDB.cacheSettings) Then
 
                 xeroOnLine.curDB.cacheSettings.loadIfNeedBe(getSelectedOLEcode())
-                For Each c As cacheSettingsCompanyClass.objectSettingsClass In xeroOnLine.curDB.cacheSettings.settings.objs
-                    UpdateDate(c.LastUpdated, c.ObjectName, c.count)
-                Next
+                If Not IsNothing(xeroOnLine.curDB.cacheSettings.settings.objs) Then
+                    For Each c As cacheSettingsCompanyClass.objectSettingsClass In xeroOnLine.curDB.cacheSettings.settings.objs
+                        UpdateDate(c.LastUpdated, c.ObjectName, c.count)
+                    Next
+                End If
 
 
             Else
@@ -238,9 +239,11 @@ Public Class frmQboCacheSettings
                 ' code, leaving the open company's settings untouched.
                 cSettings = New cacheSettingsCompanyClass(coCode)
                 cSettings.loadIfNeedBe(coCode)
-                For Each c As cacheSettingsCompanyClass.objectSettingsClass In cSettings.settings.objs
-                    UpdateDate(c.LastUpdated, c.ObjectName, c.count)
-                Next
+                If Not IsNothing(cSettings.settings.objs) Then
+                    For Each c As cacheSettingsCompanyClass.objectSettingsClass In cSettings.settings.objs
+                        UpdateDate(c.LastUpdated, c.ObjectName, c.count)
+                    Next
+                End If
 
             End If
             Me.Text = "Cached Data for :  " & ComboBoxCompanies.Text
@@ -275,6 +278,10 @@ Public Class frmQboCacheSettings
         Else
             Me.LabelAccountWarning.Text = ""
 
+        End If
+
+        If txt <> "" Then
+            Me.LabelAccountWarning.Text = Trim(Me.LabelAccountWarning.Text & "  " & txt)
         End If
 
     End Sub
@@ -572,9 +579,9 @@ Public Class frmQboCacheSettings
                 End If
 
             Case Is = "ContactGroups"
-                grpAge.Text = getLastTime(curDB.contact.xeroLastReadDateTime, fileDate)
+                grpAge.Text = getLastTime(curDB.ContactGroup.xeroLastReadDateTime, fileDate)
 
-                count2 = curDB.contact.GetCount
+                count2 = curDB.ContactGroup.GetCount
                 If count2 > count Then count = count2
 
                 grpCount.Text = count
@@ -611,6 +618,9 @@ Public Class frmQboCacheSettings
         ' any changes in two subs needs to go into both.
         Try
             Dim coCode = getSelectedOLEcode()
+            ' Rows for any other company come from LoadCacheDetails; the open company's settings
+            ' are only ever loaded with the open company's code.
+            If coCode <> current_OLECode Then Exit Try
             If IsNothing(xeroOnLine.curDB.cacheSettings) Then
                 xeroOnLine.curDB.cacheSettings = New cacheSettingsCompanyClass(coCode)
             End If
@@ -694,7 +704,7 @@ Public Class frmQboCacheSettings
 
     End Sub
 
-    Private Sub itemRefreshModeComboBox_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub itemRefreshModeComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles itemRefreshModeComboBox.SelectedIndexChanged
         If LoadingCombo = False Then
             xeroOnLine.cacheSettingsALL.UpdateComboChange_StockRefresh(itemRefreshModeComboBox)
         End If
