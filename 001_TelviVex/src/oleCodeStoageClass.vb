@@ -88,11 +88,12 @@ Public Class oleCodeStoageClass
 
 
     ''' <summary>
-    ''' Appends to the in-memory list without loading first and without checking for duplicates,
+    ''' Reloads the file, then appends to the in-memory list without checking for duplicates,
     ''' then save rewrites the whole file from that list. A repeated code keeps resolving to its
     ''' first-added tenant, because lookups stop at the first match.
     ''' </summary>
     Sub add(OLEcode As String, tenantId As String)
+        Call loadIfNeedBe()
         Dim ent As New objectSettingsClass
         ent.oleCode = OLEcode
         ent.tenantId = tenantId
