@@ -16,7 +16,7 @@ Imports Newtonsoft.Json
 ''' </summary>
 Public Class qboOnLineClass
     ''' <summary>
-    ''' Keyed by the uppercased company code that ChangeOrOpenCompany received. Entries are only
+    ''' Keyed by the tenant's own company code, as ChangeOrOpenCompany opened it. Entries are only
     ''' added there, and CloseDatabaseALL empties the whole dictionary.
     ''' </summary>
     Private xeroCompanies As New Dictionary(Of String, xeroCompanyClass)   'added to as used
@@ -120,6 +120,7 @@ Public Class qboOnLineClass
                 End If
         End If
 
+        Win.Dispose()
         Win = Nothing
 
 
@@ -258,7 +259,7 @@ Public Class qboOnLineClass
         globals.qboOnLine = Me
         globals.ApplicationName = ApplicationName_
         globals.cacheFolder = cacheFolder_
-        globals.lastWriteFolder = cacheFolder_    ' unused but could do??f
+        globals.lastWriteFolder = lastWriteFolder_    ' unused but could do??f
         globals.encryptContactCache = encryptContactCache_
         globals.xeroServer = xeroServer_
         xeroConnection.jsonEndPoint = xeroServerURL(xeroConnection.jsonEndPoint)
@@ -423,6 +424,7 @@ Public Class qboOnLineClass
         End If
         ' Calls the overload that takes only the tenant ID, which performs the DELETE request.
         If DeleteSingleCompanyConnection(tenentID) Then
+            DeleteSingleCompanyConnection = True
             CloseDatabaseALL()
             Dim ss As String = "Company '" & CompanyName & "' Connection closed."
             Call globals.Tools.Windows.TopMessageBoxOK(ss, "Disconnect Company", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
@@ -458,6 +460,7 @@ Public Class qboOnLineClass
         ' The elements of that array are read into TenantInfo through the JsonProperty names
         ' below.
         Dim connections As List(Of TenantInfo) = JsonConvert.DeserializeObject(Of List(Of TenantInfo))(json)
+        If connections Is Nothing Then Return False
         Dim IdToFind As String = FindTenantId(connections, tenentId)
         If IdToFind IsNot Nothing Then
             ' Found tenant ID, so proceed with the DELETE request
@@ -574,6 +577,7 @@ Public Class qboOnLineClass
         ' Everything after this runs only if the revoke succeeded; otherwise local state and files
         ' are left untouched.
         If xeroConnection.revokeXeroToken(_returnedRefreshToken) Then
+            XeroRevokeTokenAndAllConnections = True
             CloseDatabaseALL()
             xeroConnection.conntionHasBeenMade = False
             Dim s As String = "Token has been Revoked.   Connection to Xero Closed." & vbCrLf & vbCrLf & "Please close Excel and uninstall WelneNex."
@@ -678,13 +682,13 @@ Public Class qboOnLineClass
                                 ' cache is located only after setOLECode below.
                                 xCompany.tenantId = GotIt.tenantId
                                 xCompany.CompanyName = GotIt.tenantName
-                                ' The dictionary key is the uppercased request, matching the
-                                ' lookups above. It is "" when the request was empty.
+                                ' The dictionary key is the tenant's own code, so it matches
+                                ' current_OLECode once the company is open.
                                 current_OLECode = CompanyCode                          ' needed for folder and file names 
 
-                                ' Add cannot collide here, because this branch runs only after
-                                ' ContainsKey ruled the key out.
-                                xeroCompanies.Add(current_OLECode, xCompany)  ' create it so the current_OLECode is known file increate    )
+                                ' Assigning through the indexer replaces any earlier entry held
+                                ' under the same tenant code.
+                                xeroCompanies(GotIt.OLECode) = xCompany  ' create it so the current_OLECode is known file increate    )
                                 ' current_OLECode is switched to the tenant's own code before
                                 ' setOLECode, so the company and its cache files take the tenant's
                                 ' spelling.
@@ -830,6 +834,7 @@ Public Class qboOnLineClass
 
         End If
 
+        Win.Dispose()
         Win = Nothing
 
     End Function
@@ -871,7 +876,7 @@ Public Class qboOnLineClass
                 Return False
             End If
         End If
-        Call GetCompanyListToDisplay(list, "", SelectedOLECode)
+        GetConnectedCompanyListToDisplay = GetCompanyListToDisplay(list, "", SelectedOLECode)
 
         ' Hides the tenant id column while leaving the value in the row for code that reads
         ' SubItems(2).
@@ -923,6 +928,7 @@ Public Class qboOnLineClass
 
         Next
 
+        GetCompanyListToDisplay = True
     End Function
 
     ''' <summary>
