@@ -8,9 +8,10 @@ Public Class visualFeedbackClass
 
 
     ''' <summary>
-    ''' Only drops the reference, so the next frmStatusShow creates a new form.
+    ''' Disposes the form and drops the reference, so the next frmStatusShow creates a new form.
     ''' </summary>
     Sub ResetAllCache()
+        If Not IsNothing(frmStatus) Then frmStatus.Dispose()
         frmStatus = Nothing
     End Sub
 
