@@ -66,8 +66,8 @@ Public Class xeroBanding
     End Sub
     ''' <summary>
     ''' Loads if needed, then puts a tab-separated table on the clipboard: a Name/Type header plus
-    ''' one row per theme. Any exception is swallowed, including one raised when jsonData is still
-    ''' Nothing, and the method returns True either way.
+    ''' one row per theme. Any exception, including one raised when jsonData is still Nothing, is
+    ''' shown in a message and the method returns False.
     ''' </summary>
     Function copyToClipBoard() As Boolean
         Try
@@ -86,10 +86,12 @@ Public Class xeroBanding
             Tools.Visual.HourGlass(False)
             MsgBox("Data is on Clipboard", MsgBoxStyle.Information, ApplicationName)
         Catch ex As Exception
-
+            Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            Return False
         End Try
 
-        ' Runs after the Try as well, so a caught exception does not leave the hourglass showing.
+        ' Runs after the Try as well; the Catch clears the hourglass itself before returning.
         Tools.Visual.HourGlass(False)
         Return True
     End Function
@@ -251,117 +253,118 @@ Public Class xeroBanding
 
         Do
             LoadRecsIfNeedBe()
-            Dim xx As New frmDisplayList3Col
-            xx.Initialise("Xero", "Branding")
-            xx.ListViewBox.Items.Clear()
-            If TyedSoFar <> "" Then
-                Dim s As String = Microsoft.VisualBasic.Left(TyedSoFar, 1)
-                'Is the first charactor a letter?
-                If Asc(s) > 58 And Search_CodeIsANumber Then searchingOnName = True
-            End If
-            ' If this search is allowed to search by Name as well as code, then do the name search also.
-            If Search_AllowNameSearch Then searchingOnName = True
-            Dim nm As String = ""
-            Dim name As String = ""
-            Dim count As Long = 0
-            Dim firstCode As String = ""
-            Dim TyedSoFarLen As Integer = Len(TyedSoFar)
-            Dim tys As String = UCase(TyedSoFar)
-            ' Walks recListCode, keyed by theme name. Entries with an empty key are never listed.
-            For Each ro In recListCode
-                Dim str As String = ""
-                If ro.Key <> "" Then
-                    If Search_BasedOnNameElseDetail Then
-                        name = ro.Value.detail
-                    Else
-                        name = ro.Value.name
-                    End If
-                    Dim addRecord As Boolean = False
-                    If searchForBlank Then
-                        addRecord = True
-                    Else
-
-                        If searchingOnName Then
-                            ' Both sides are upper-cased. A record matches when its code starts
-                            ' with the typed text or its name column contains it anywhere, so
-                            ' "inv" matches a record named "Standard INVOICE".
-                            If Microsoft.VisualBasic.Left(UCase(ro.Key), TyedSoFarLen) = tys Or UCase(name).Contains(tys) Then
-                                addRecord = True
-                            End If
+            Using xx As New frmDisplayList3Col
+                xx.Initialise("Xero", "Branding")
+                xx.ListViewBox.Items.Clear()
+                If TyedSoFar <> "" Then
+                    Dim s As String = Microsoft.VisualBasic.Left(TyedSoFar, 1)
+                    'Is the first charactor a letter?
+                    If Asc(s) > 58 And Search_CodeIsANumber Then searchingOnName = True
+                End If
+                ' If this search is allowed to search by Name as well as code, then do the name search also.
+                If Search_AllowNameSearch Then searchingOnName = True
+                Dim nm As String = ""
+                Dim name As String = ""
+                Dim count As Long = 0
+                Dim firstCode As String = ""
+                Dim TyedSoFarLen As Integer = Len(TyedSoFar)
+                Dim tys As String = UCase(TyedSoFar)
+                ' Walks recListCode, keyed by theme name. Entries with an empty key are never listed.
+                For Each ro In recListCode
+                    Dim str As String = ""
+                    If ro.Key <> "" Then
+                        If Search_BasedOnNameElseDetail Then
+                            name = ro.Value.detail
                         Else
-                            If Microsoft.VisualBasic.Left(UCase(ro.Key), TyedSoFarLen) = tys Then
-                                addRecord = True
+                            name = ro.Value.name
+                        End If
+                        Dim addRecord As Boolean = False
+                        If searchForBlank Then
+                            addRecord = True
+                        Else
+
+                            If searchingOnName Then
+                                ' Both sides are upper-cased. A record matches when its code starts
+                                ' with the typed text or its name column contains it anywhere, so
+                                ' "inv" matches a record named "Standard INVOICE".
+                                If Microsoft.VisualBasic.Left(UCase(ro.Key), TyedSoFarLen) = tys Or UCase(name).Contains(tys) Then
+                                    addRecord = True
+                                End If
+                            Else
+                                If Microsoft.VisualBasic.Left(UCase(ro.Key), TyedSoFarLen) = tys Then
+                                    addRecord = True
+                                End If
+                            End If
+                        End If
+
+                        'Filter : Do we need to filter the list?
+                        If addRecord = True And brand_Filter <> branding_FilterType.all Then
+                            Select Case brand_Filter
+                                Case branding_FilterType.INVOICE
+                                    ' Keeps only themes whose Type is exactly "INVOICE".
+                                    If Not ro.Value.obj.Type = "INVOICE" Then addRecord = False
+                                Case branding_FilterType.sales
+                            End Select
+                        End If
+                        If addRecord = True Then
+                            If count = 0 Then
+                                firstCode = ro.Key
+                            End If
+                            Dim xxlvt As New System.Windows.Forms.ListViewItem
+                            xxlvt.Text = ro.Key
+                            If count = 0 Then xxlvt.Selected = True
+                            xxlvt.SubItems.Add(name)
+                            xx.ListViewBox.Items.Add(xxlvt)
+                            count = count + 1
+                        Else
+                            ' In prefix-only mode, the first miss after any match ends the loop. This
+                            ' relies on recListCode yielding entries in code order.
+                            If searchingOnName = False Then
+                                If count > 0 Then
+                                    'Because the acc list is in account order
+                                    'no need to waste further processing the file
+                                    Exit For
+                                End If
                             End If
                         End If
                     End If
+                Next
 
-                    'Filter : Do we need to filter the list?
-                    If addRecord = True And brand_Filter <> branding_FilterType.all Then
-                        Select Case brand_Filter
-                            Case branding_FilterType.INVOICE
-                                ' Keeps only themes whose Type is exactly "INVOICE".
-                                If Not ro.Value.obj.Type = "INVOICE" Then addRecord = False
-                            Case branding_FilterType.sales
-                        End Select
-                    End If
-                    If addRecord = True Then
-                        If count = 0 Then
-                            firstCode = ro.Key
-                        End If
-                        Dim xxlvt As New System.Windows.Forms.ListViewItem
-                        xxlvt.Text = ro.Key
-                        If count = 0 Then xxlvt.Selected = True
-                        xxlvt.SubItems.Add(name)
-                        xx.ListViewBox.Items.Add(xxlvt)
-                        count = count + 1
+                ' A single match is returned at once without showing the dialog.
+                If count = 1 Then
+                    If andReturnCommaName = True Then
+                        retStr = firstCode & ", " & getNameByCode(firstCode)
                     Else
-                        ' In prefix-only mode, the first miss after any match ends the loop. This
-                        ' relies on recListCode yielding entries in code order.
-                        If searchingOnName = False Then
-                            If count > 0 Then
-                                'Because the acc list is in account order
-                                'no need to waste further processing the file
-                                Exit For
-                            End If
-                        End If
-                    End If
-                End If
-            Next
-
-            ' A single match is returned at once without showing the dialog.
-            If count = 1 Then
-                If andReturnCommaName = True Then
-                    retStr = firstCode & ", " & getNameByCode(firstCode)
-                Else
-                    retStr = firstCode
-                End If
-                Exit Do
-            End If
-            If count > 0 Then
-                xx.Text = WindowTitle
-                xx.SetColWidth(0, "", Search_Col1_width)
-                xx.SetColWidth(1, "", Search_Col2_width)
-                xx.SetColWidth(2, "", Search_Col3_width)
-                xx.enableRefresh()
-                Dim result As DialogResult
-                result = xx.ShowDialog()
-                ' When the user asked for a refresh, the caches are cleared and the loop reloads
-                ' and rebuilds the list. Otherwise the loop ends, returning "" unless OK was
-                ' pressed.
-                If xx.retRefresh = False Then
-                    If xx.retOk = True Then
-                        retStr = xx.ret_Code
-                        If andReturnCommaName = True Then
-                            retStr = retStr & ", " & getNameByCode(retStr)
-                        End If
+                        retStr = firstCode
                     End If
                     Exit Do
                 End If
-                ResetAllCache()
-                forceCacheRefreshOnNextRead()
-            Else
-                Exit Do
-            End If
+                If count > 0 Then
+                    xx.Text = WindowTitle
+                    xx.SetColWidth(0, "", Search_Col1_width)
+                    xx.SetColWidth(1, "", Search_Col2_width)
+                    xx.SetColWidth(2, "", Search_Col3_width)
+                    xx.enableRefresh()
+                    Dim result As DialogResult
+                    result = xx.ShowDialog()
+                    ' When the user asked for a refresh, the caches are cleared and the loop reloads
+                    ' and rebuilds the list. Otherwise the loop ends, returning "" unless OK was
+                    ' pressed.
+                    If xx.retRefresh = False Then
+                        If xx.retOk = True Then
+                            retStr = xx.ret_Code
+                            If andReturnCommaName = True Then
+                                retStr = retStr & ", " & getNameByCode(retStr)
+                            End If
+                        End If
+                        Exit Do
+                    End If
+                    ResetAllCache()
+                    forceCacheRefreshOnNextRead()
+                Else
+                    Exit Do
+                End If
+            End Using
         Loop
 
         Return retStr
