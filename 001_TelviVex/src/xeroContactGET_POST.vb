@@ -141,7 +141,7 @@ Public Class xeroContactGET_POST
 
     End Function
     ''' <summary>
-    ''' Queues this contact's ID, fetches, and takes the first contact in the reply as rec. IDs
+    ''' Queues this contact's ID, fetches, and takes the contact with that ID in the reply as rec. IDs
     ''' queued earlier go out in the same request.
     ''' </summary>
     Function getRecByAnyThingFromServer(code As String) As Boolean
@@ -150,8 +150,7 @@ Public Class xeroContactGET_POST
             Dim ID As String = xeroOnLine.curDB.contact.rec.ContactID
             listOfIDsToGet.Add(ID)
             If LoadRecs() = True Then
-                rec = jsonBulkGETData.Contacts.Item(0)
-                Return True
+                Return getRecByAnyThingFromGotList(ID)
             Else
                 Return False
             End If
@@ -180,7 +179,7 @@ Public Class xeroContactGET_POST
     ''' Appends contRec to the pending POST. A row whose key is already tracked returns False and
     ''' its contact is not added.
     ''' </summary>
-    Public Function addRecordToUpdate(contRec As Contact, ExcelRow As trackExcelUpdateClass, DataErrorText As String) As Boolean
+    Public Function addRecordToUpdate(contRec As Contact, ExcelRow As trackExcelUpdateClass, ByRef DataErrorText As String) As Boolean
 
 
         If IsNothing(jsonPOSTData) Then jsonPOSTData = New jsonPOSTClass
@@ -221,7 +220,7 @@ Public Class xeroContactGET_POST
         'https://api.xero.com/API.XRO/2.0/Contacts"
 
 
-        If Not thisJSON = "" Then
+        If isValidJSONresponse(retJSON) Then
             jsonBulkGETData = Newtonsoft.Json.JsonConvert.DeserializeObject(Of jsonClass)(retJSON)
             Return True
         Else

@@ -174,9 +174,8 @@ Public Class xeroProductGET_POST
     Property rec As Item
 
     ''' <summary>
-    ''' Queues the found ID and runs LoadRecs, then takes the first item of the reply. The ID list
-    ''' is not cleared here, so IDs queued earlier are fetched in the same request and rec takes
-    ''' whichever item the server lists first.
+    ''' Queues the found ID and runs LoadRecs, then takes the item with that ID from the reply as
+    ''' rec. IDs queued earlier are fetched in the same request.
     ''' </summary>
     Function getRecByAnyThingFromServer(code As String, Optional tryToMatchName As Boolean = False) As Boolean ' will search by Name, part name, email etc... Geta All details from db if found
 
@@ -189,8 +188,7 @@ Public Class xeroProductGET_POST
         listOfIDsToGet.Add(newID)
 
         If LoadRecs() Then
-            rec = jsonBulkGETData.Items(0)
-            Return True
+            Return getRecByAnyThingFromGotList(newID)
         Else
             Return False
         End If
@@ -226,7 +224,7 @@ Public Class xeroProductGET_POST
     ''' item whose code is already in excelRowList is refused with False: if row 7 repeats row 3's
     ''' code, row 7 is not added and row 3's item stays.
     ''' </summary>
-    Function addRecordToUpdate(it As Item, ExcelRow As trackExcelUpdateClass, DataErrorText As String) As Boolean
+    Function addRecordToUpdate(it As Item, ExcelRow As trackExcelUpdateClass, ByRef DataErrorText As String) As Boolean
 
         If IsNothing(jsonPOSTData) Then
             jsonPOSTData = New jsonPOSTClass
@@ -267,7 +265,7 @@ Public Class xeroProductGET_POST
             Return False
         End If
 
-        If jsonPOST <> "" Then
+        If isValidJSONresponse(res) Then
             ' The server reply is read back into jsonBulkGETData, reusing the GET response shape.
             jsonBulkGETData = Newtonsoft.Json.JsonConvert.DeserializeObject(Of jsonClass)(res)
 

@@ -36,10 +36,17 @@ Public Class StandInMaintenanceTests
         Dim post = db.contactGetPOST
         post.ResetAllCache()
         post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = "Stand-in Contact", .AccountNumber = "STD001"}, New trackExcelUpdateClass With {.excelRow = 2, .AccountNumber = "STD001"}, "")
+        ' A second row with the same account number is refused, and the caller is told why.
+        Dim refused As String = ""
+        Assert.False(post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = "Again"}, New trackExcelUpdateClass With {.excelRow = 3, .AccountNumber = "STD001"}, refused))
+        Assert.Contains("row 3", refused)
         Assert.True(post.saveAll(), DataErrorText)
         db.contact.forceCacheRefreshOnNextRead()
         post.ResetAllCache()
+        ' A contact queued earlier goes out in the same request; the one asked for is still the one read.
+        Assert.True(post.addToGetList("BAY001"))
         Assert.True(post.getRecByAnyThingFromServer("STD001"), DataErrorText)
+        Assert.Equal("STD001", post.rec.AccountNumber)
 
         Dim contact = post.rec
         contact.Name = "Stand-in Contact Ltd"
