@@ -556,8 +556,8 @@ Public Class xeroContactRecord
 
         ''' <summary>
         ''' Each phone adds one tab-terminated column, built the same way as in getPhoneByType.
-        ''' The loop stops once the count exceeds four, so with five or more phones the result
-        ''' has five columns.
+        ''' The loop stops once the count reaches four, so with five or more phones the result
+        ''' has four columns.
         ''' </summary>
         Function getPhone1to4() As String
             getPhone1to4 = ""
@@ -566,7 +566,7 @@ Public Class xeroContactRecord
             For Each phn In Phones
                 getPhone1to4 &= Tools.Text.AddPrefixIfNotBlank(phn.PhoneCountryCode, " ") & Tools.Text.AddPrefixIfNotBlank(phn.PhoneAreaCode, " ") & Tools.Text.AddPrefixIfNotBlank(phn.PhoneNumber, " ") & vbTab
                 No += 1
-                If No > 4 Then Exit For
+                If No > 3 Then Exit For
             Next
 
             ' Pads fewer phones out to four columns. For example, two phones give the two
@@ -692,10 +692,10 @@ Public Class xeroContactRecord
                     calculateDueDate = THTransDate.AddDays(DayNo)
                 Case "DAYSAFTERBILLMONTH"  '("M") 'Days after end of month of the invoice date
                     ' Going to the 1st of the next month avoids AddMonths clamping the day.
-                    ' Counting starts from that 1st, so Day 0 gives the 1st of the next month
-                    ' and Day 20 gives the 21st.
+                    ' Counting starts from the end of the month, so Day 1 gives the 1st of the
+                    ' next month and Day 20 gives the 20th.
                     Dim d As Date = THTransDate.AddMonths(1)
-                    Return DateSerial(d.Year, d.Month, 1).AddDays(DayNo)
+                    Return DateSerial(d.Year, d.Month, 1).AddDays(DayNo - 1)
                 Case "OFCURRENTMONTH"  '("C") 'Specific day of the month that the invoice has been created.
                     ' A transaction on the 20th with Day 25 falls due on the 25th of the same
                     ' month. With Day 10 the day has already passed, so it falls due on the
@@ -707,8 +707,7 @@ Public Class xeroContactRecord
                     End If
                 Case "OFFOLLOWINGMONTH"  '("F") 'Specific day in the following month.
                     ' A transaction on the 20th with Day 25 falls due on the 25th of the next
-                    ' month. With Day 10 it falls due on the 10th two months on, because the
-                    ' day has already passed in the transaction month.
+                    ' month. With Day 10 it also falls due on the 10th of the next month.
                     If DayNo < 31 Then
                         calculateDueDate = calculateDueDateOfFollowingMonth(DayNo, 1, THTransDate)
                     Else
@@ -728,12 +727,13 @@ Public Class xeroContactRecord
             Return DateSerial(d.Year, d.Month, 1).AddDays(-1)
         End Function
         ''' <summary>
-        ''' AddMonth is 0 for the current month or 1 for the following one, and a day earlier
-        ''' than the transaction's day pushes the result a further month on. DateSerial rolls an
-        ''' overlong day forward, so Day 30 aimed at February lands in early March.
+        ''' AddMonth is 0 for the current month or 1 for the following one, and for the current
+        ''' month a day earlier than the transaction's day pushes the result a further month on.
+        ''' DateSerial rolls an overlong day forward, so Day 30 aimed at February lands in early
+        ''' March.
         ''' </summary>
         Private Function calculateDueDateOfFollowingMonth(DayNo As Long, AddMonth As Long, THTransDate As Date) As Date
-            If DayNo < THTransDate.Day Then
+            If AddMonth = 0 AndAlso DayNo < THTransDate.Day Then
                 Dim d As Date = THTransDate.AddMonths(AddMonth + 1)
                 Return DateSerial(d.Year, d.Month, DayNo)
             Else

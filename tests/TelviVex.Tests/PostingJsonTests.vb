@@ -64,6 +64,15 @@ Public Class PostingJsonTests
         Assert.Equal(6.0, CDbl(items(1)("UnitAmount")))
     End Sub
 
+    <Fact> Public Sub ContactTermsAfterMonthEndAndOfFollowingMonthGiveTheDueDate()
+        Dim contact As New xeroContactRecord.Contact With {.PaymentTerms = New xeroContactRecord.PaymentTerms With {
+            .Sales = New xeroContactRecord.Sales With {.Day = 20, .Type = "DAYSAFTERBILLMONTH"}}}
+        Assert.Equal(DateSerial(2024, 2, 20), contact.calculateDueDate(True, False, DateSerial(2024, 1, 15)))
+
+        contact.PaymentTerms.Sales = New xeroContactRecord.Sales With {.Day = 10, .Type = "OFFOLLOWINGMONTH"}
+        Assert.Equal(DateSerial(2024, 2, 10), contact.calculateDueDate(True, False, DateSerial(2024, 1, 20)))
+    End Sub
+
     <Fact> Public Sub OrderWithoutDateStartsWithContact()
         Dim posting As New xeroTransactionPosting
         Dim head As New xeroTransactionPosting.transactionHeaderClass With {.THContactID = "s-4", .THRef = "Order 5"}
