@@ -21,8 +21,8 @@ Public Class xeroCurrency
 
     ''' <summary>
     ''' Builds tab-separated text with a header row and one row per currency, in response order. Any
-    ''' exception is swallowed, the hourglass is cleared after the Try in every case, and the
-    ''' function returns True regardless.
+    ''' exception is shown in a message box and the function returns False. The hourglass is cleared
+    ''' in every case, and the function returns True on success.
     ''' </summary>
     Public Function copyToClipBoard() As Boolean
         Dim sb As StringBuilder
@@ -48,7 +48,9 @@ Public Class xeroCurrency
 
 
         Catch ex As Exception
-
+            Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            Return False
         End Try
         Tools.Visual.HourGlass(False)
         Return True
