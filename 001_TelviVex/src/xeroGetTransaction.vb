@@ -23,14 +23,15 @@ Public Class xeroGetTransaction
 
 	''' <summary>
 	''' Builds a tab-separated table of the cached invoices and puts it on the clipboard, so pasting
-	''' into a spreadsheet gives one cell per field and one row per invoice. It returns True in
-	''' every case, including when an exception stops the copy.
+	''' into a spreadsheet gives one cell per field and one row per invoice. It returns False when
+	''' an exception stops the copy, and True otherwise.
 	''' </summary>
 	Public Function copyToClipBoard() As Boolean
+		Dim copied As Boolean = True
 		Try
 			' Makes sure jsonData holds records before the loop reads them. If the field is still
 			' Nothing or an invoice has no Contact, the exception is caught, nothing is copied and
-			' no message appears.
+			' the error message is shown.
 			LoadRecsIfNeedBe(False)
 			globals.Tools.Visual.HourGlass(-1)
 			Dim sb As New Text.StringBuilder
@@ -50,11 +51,14 @@ Public Class xeroGetTransaction
 			globals.Tools.Visual.HourGlass(0)
 			MsgBox("Data is on Clipboard", MsgBoxStyle.Information, globals.ApplicationName)
 		Catch ex As Exception
+			copied = False
+			globals.Tools.Visual.HourGlass(0)
+			MsgBox(ex.Message, MsgBoxStyle.Exclamation, globals.ApplicationName)
 		End Try
 		' Runs again after the Try so the HourGlass(0) call still happens when an exception skips
 		' the one inside the block.
 		globals.Tools.Visual.HourGlass(0)
-		Return True
+		Return copied
 	End Function
 
 	''' <summary>
@@ -100,6 +104,10 @@ Public Class xeroGetTransaction
 			' invoices.
 			MyBase.LoadRecsIfNeedBe(False)
 			listRead = True
+			If Me.jsonData IsNot Nothing AndAlso Me.jsonData.Invoices IsNot Nothing Then
+				numberOfRecs = Me.jsonData.Invoices.Length
+			End If
+			result = numberOfRecs
 		Catch ex As Exception
 			' Errors are reported through globals.DataErrorText, which was cleared at the start of
 			' the call, instead of being thrown to the caller.
