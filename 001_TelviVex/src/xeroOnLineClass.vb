@@ -15,7 +15,7 @@ Imports System.Threading
 ''' </summary>
 Public Class xeroOnLineClass
     ''' <summary>
-    ''' Keyed by company code, which ChangeOrOpenCompany upper-cases. Entries are added lazily
+    ''' Keyed by the tenant's own company code, as ChangeOrOpenCompany opened it. Entries are added lazily
     ''' as companies are opened, and CloseDatabaseALL empties the whole dictionary.
     ''' </summary>
     Private xeroCompanies As Dictionary(Of String, xeroCompanyClass) = New Dictionary(Of String, xeroCompanyClass)
@@ -71,6 +71,7 @@ Public Class xeroOnLineClass
         ' Each walks it would throw.
         For Each command As String In asyncList
             Dim parts() = command.Split(New String() {"|"}, StringSplitOptions.None)
+            cls = Nothing
 
             Try
 
@@ -388,6 +389,7 @@ Public Class xeroOnLineClass
         If DeleteSingleCompanyConnection(tenentID) Then
             'if true all disconnected and connections closed.
             CloseDatabaseALL()
+            DeleteSingleCompanyConnection = True
             Dim warningText As String = "Company '" & CompanyName & "' Connection closed."
             Tools.Windows.TopMessageBoxOK(warningText, "Disconnect Company", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
@@ -432,6 +434,9 @@ Public Class xeroOnLineClass
         globals.xeroOnLine.xeroConnection.getJSON("connections", jsonresponse, "", "", xeroServerURL("https://api.xero.com/connections"))
 
         Dim tenants As List(Of TenantInfo) = JsonConvert.DeserializeObject(Of List(Of TenantInfo))(jsonresponse)
+        If tenants Is Nothing Then
+            Return False
+        End If
         Dim foundId As String = FindTenantId(tenants, tenentId)
 
         Dim success As Boolean
@@ -542,6 +547,7 @@ Public Class xeroOnLineClass
                 ' Clearing the tenant list stops companies from the revoked token from being
                 ' offered in later lists.
                 xeroConnection.jsonDataTennentList.Clear()
+                XeroRevokeTokenAndAllConnections = True
 
                 'delete cache file.   might not be juse one file.
                 Try
@@ -647,13 +653,10 @@ Public Class xeroOnLineClass
                                 nextDb.tenantId = rec.tenantId
                                 nextDb.CompanyName = rec.tenantName
 
-                                ' The dictionary key is the requested code, and
-                                ' current_OLECode then takes the tenant's own OLECode. These
-                                ' are equal except when "" was requested: the entry is then
-                                ' filed under "" while the selection uses the first tenant's
-                                ' code, for example "ABC".
+                                ' The dictionary key is the tenant's own code, so it matches
+                                ' current_OLECode once the company is open.
                                 current_OLECode = CompanyCode
-                                xeroCompanies.Add(current_OLECode, nextDb)
+                                xeroCompanies(rec.OLECode) = nextDb
 
                                 current_OLECode = rec.OLECode
                                 nextDb.setOLECode(current_OLECode)
@@ -803,6 +806,7 @@ Public Class xeroOnLineClass
 
         End If
 
+        frmList.Dispose()
         frmList = Nothing
 
         Return SelOK
@@ -855,7 +859,7 @@ Public Class xeroOnLineClass
 
         ' After the rows are filled, the tenant id column is given zero width so the id stays
         ' in each row while hidden, and the name column is widened to fit the default marker.
-        GetCompanyListToDisplay(list, "", SelectedOLECode)
+        GetConnectedCompanyListToDisplay = GetCompanyListToDisplay(list, "", SelectedOLECode)
 
         'hide tenentId and change blank company code title text.
         list.Columns(2).Width = 0
@@ -910,6 +914,7 @@ Public Class xeroOnLineClass
 
 
             Next
+            GetCompanyListToDisplay = True
 
         End If
     End Function
@@ -987,6 +992,7 @@ Public Class xeroOnLineClass
                 End If
             End If
 
+            frm.Dispose()
             frm = Nothing
 
         End If
