@@ -209,12 +209,12 @@ Public Class xeroConnectionClass
             ' With LogCacheDirectory on, each GET writes a file named after the cleaned URL plus a
             ' timestamp to the second. Two calls for the same URL within one second share a file
             ' name.
-            If Me.LogCacheDirectory Then Tools.file.WriteTextToFile(cacheFolder & "\" & CleanFileName(jsonEndPoint & url) & "_" & Format(Now(), "yyyyMMddhhmmss") & ".json", jsonEndPoint & url & Environment.NewLine & "Error:" & DataErrorText, -1, -1)
+            If Me.LogCacheDirectory Then Tools.file.WriteTextToFile(cacheFolder & "\" & CleanFileName(jsonEndPoint & url) & "_" & Format(Now(), "yyyyMMddHHmmss") & ".json", jsonEndPoint & url & Environment.NewLine & "Error:" & DataErrorText, -1, -1)
 
             Return False
         Else
             returnedJSON = resp.BodyStr
-            If Me.LogCacheDirectory Then Tools.file.WriteTextToFile(cacheFolder & "\" & CleanFileName(jsonEndPoint & url) & "_" & Format(Now(), "yyyyMMddhhmmss") & ".json", jsonEndPoint & url & Environment.NewLine & returnedJSON, -1, -1)
+            If Me.LogCacheDirectory Then Tools.file.WriteTextToFile(cacheFolder & "\" & CleanFileName(jsonEndPoint & url) & "_" & Format(Now(), "yyyyMMddHHmmss") & ".json", jsonEndPoint & url & Environment.NewLine & returnedJSON, -1, -1)
 
             If logJson Then Tools.file.WriteTextToFile(cacheFolder & "\AA_JSON_GET_return.json", returnedJSON, -1, -1)
             Dim try_again As Boolean = False

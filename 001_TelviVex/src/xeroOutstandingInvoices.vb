@@ -4,7 +4,7 @@ Imports Newtonsoft.Json
 Public Class xeroOutstandingInvoices
     ''' <summary>
     ''' Sorted by a key built in readJSONdataUpdate (contact sequence, inverted days overdue,
-    ''' invoice number), so enumeration runs contact by contact with the most overdue invoice first.
+    ''' invoice number, invoice ID), so enumeration runs contact by contact with the most overdue invoice first.
     ''' </summary>
     Public transactionsOrdered As SortedList(Of String, outStandingTrans)
     ''' <summary>
@@ -92,7 +92,7 @@ Public Class xeroOutstandingInvoices
             ' read from earlier pages stay in the list.
             If Not xeroOnLine.xeroConnection.getJSON(whereOptions & "&page=" & recPage, json, "", "", "") Then
                 xeroOnLine.visualFeedback.frmStatusClose()
-                If globals.logJson Then Tools.file.WriteTextToFile(cacheFolder & "\AA_Outstanding" & Format(Now, "yyyyMMddhhmmss") & "_" & totalNoRecords & "_FAIL.json", url & whereOptions, -1, -1)
+                If globals.logJson Then Tools.file.WriteTextToFile(cacheFolder & "\AA_Outstanding" & Format(Now, "yyyyMMddHHmmss") & "_" & totalNoRecords & "_FAIL.json", url & whereOptions, -1, -1)
                 'reached end
                 Return False
             End If
@@ -116,7 +116,7 @@ Public Class xeroOutstandingInvoices
             recPage += 1
             If xeroOnLine.visualFeedback.frmStatusIsStop() Then blOutsForThisContactOnly = True
         End While
-        If globals.logJson Then Tools.file.WriteTextToFile(cacheFolder & "\AA_Outstanding" & Format(Now, "yyyyMMddhhmmss") & "_" & totalNoRecords & "_OK.json", "totalNoRecords:" & totalNoRecords & vbNewLine & invoicelog.ToString, -1, -1)
+        If globals.logJson Then Tools.file.WriteTextToFile(cacheFolder & "\AA_Outstanding" & Format(Now, "yyyyMMddHHmmss") & "_" & totalNoRecords & "_OK.json", "totalNoRecords:" & totalNoRecords & vbNewLine & invoicelog.ToString, -1, -1)
         xeroOnLine.visualFeedback.frmStatusClose()
         Return totalNoRecords > 0
 
@@ -172,11 +172,11 @@ Public Class xeroOutstandingInvoices
                     numberOfDaysoverdue = 50000 - numberOfDaysoverdue
                 End With
                 ' Example: the third contact with an invoice due 30 days ago gives 50000-30=49970
-                ' and the key "00003" & "49970" & invoice number. An invoice 45 days overdue gives
+                ' and the key "00003" & "49970" & invoice number & invoice ID. An invoice 45 days overdue gives
                 ' 49955 and sorts ahead of it, and one due in 10 days gives 50010 and sorts after
-                ' both. The invoice number makes keys unique within a day; Add throws if a key
-                ' repeats.
-                transactionsOrdered.Add(Format(contactCount, "00000") & Format(numberOfDaysoverdue, "00000") & curItem.InvoiceNumber, curOutTrans)
+                ' both. The invoice number orders keys within a day and the invoice ID keeps them
+                ' unique; Add throws if a key repeats.
+                transactionsOrdered.Add(Format(contactCount, "00000") & Format(numberOfDaysoverdue, "00000") & curItem.InvoiceNumber & curItem.InvoiceID, curOutTrans)
                 count = count + 1
             Next
         End If
@@ -201,7 +201,7 @@ Public Class xeroOutstandingInvoices
 
         For Each kvp In transactionsOrdered
             With kvp.Value
-                invoiceog.AppendLine("""" & .InvoiceNumber & """,""" & .ref2 & """,""" & .InvoiceNumberID & """,""" & .contactAccountNumber & """,""" & .contactName & """,""" & .OutStandingAmountInCurrency & """,""" & .TransDate & """,""" & .DueDateDate & """,""" & .CurrencyCode & """,""" & .DocumentToBaseCurrencyRate & """")
+                invoiceog.AppendLine("""" & Replace(.InvoiceNumber, """", """""") & """,""" & Replace(.ref2, """", """""") & """,""" & .InvoiceNumberID & """,""" & .contactAccountNumber & """,""" & Replace(.contactName, """", """""") & """,""" & .OutStandingAmountInCurrency & """,""" & .TransDate & """,""" & .DueDateDate & """,""" & .CurrencyCode & """,""" & .DocumentToBaseCurrencyRate & """")
             End With
         Next
 
