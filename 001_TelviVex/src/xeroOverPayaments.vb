@@ -182,9 +182,10 @@ Public Class xeroOverPayaments
                 End With
 
                 ' The key is contact number (5 digits), then inverted age (5 digits), then
-                ' position on the page. For example, contact 2, age 10 days, first record gives
-                ' "00002499900".
-                transactionsOrdered.Add(Format(contactCount, "00000") & Format(daysOutstanding, "00000") & count, newTrans)
+                ' position on the page, then "_" and the number of entries already held, which
+                ' keeps every key distinct. For example, contact 2, age 10 days, first record gives
+                ' a key starting "00002499900_".
+                transactionsOrdered.Add(Format(contactCount, "00000") & Format(daysOutstanding, "00000") & count & "_" & Format(transactionsOrdered.Count, "000000000"), newTrans)
 
                 count += 1
 
@@ -202,7 +203,7 @@ Public Class xeroOverPayaments
         sb.AppendLine("""InvoiceNumber"",""ref2"",""OverPaymentID"",""contactAccNo"",""RemainingCredit"",""Date"",""x"",""CurrencyCode"",""TotalOverPayament""")
         For Each kvp As KeyValuePair(Of String, overPayement) In transactionsOrdered
             With kvp.Value
-                sb.AppendLine("""""" & ",""" & .Reference & """,""" & .OverPaymentID & """,""" & .contactName & """,""" & .RemainingCredit & """,""" & .TransDate & """,""" & """,""" & .CurrencyCode & """,""" & .TotalOverPayament & """")
+                sb.AppendLine("""""" & ",""" & Replace(.Reference, """", """""") & """,""" & .OverPaymentID & """,""" & Replace(.contactName, """", """""") & """,""" & .RemainingCredit & """,""" & .TransDate & """,""" & """,""" & .CurrencyCode & """,""" & .TotalOverPayament & """")
             End With
         Next
         Return sb.ToString
