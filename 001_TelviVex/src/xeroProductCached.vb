@@ -80,6 +80,7 @@ Public Class xeroProductCached : Inherits commonEntity
     ''' header's SalesPrice to PurchaseTax columns.
     ''' </summary>
     Public Function copyToClipBoard() As Boolean
+        Dim copiedOK As Boolean = True
         Try
             LoadRecsIfNeedBe()
             Tools.Visual.HourGlass(True)
@@ -120,17 +121,20 @@ Public Class xeroProductCached : Inherits commonEntity
                 End With
             Next
             ' Clipboard access in Windows Forms needs a single-threaded apartment thread; an
-            ' exception raised here is swallowed by the empty Catch below.
+            ' exception raised here is shown and reported through DataErrorText and a False result.
             System.Windows.Forms.Clipboard.Clear()
             System.Windows.Forms.Clipboard.SetText(export.ToString)
             Tools.Visual.HourGlass(False)
             MsgBox("Data is on Clipboard", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, ApplicationName)
         Catch ex As Exception
+            DataErrorText = ex.Message
+            copiedOK = False
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
         End Try
         ' Runs after the Catch as well, so the wait cursor is turned off even when loading or
         ' clipboard access throws.
         Tools.Visual.HourGlass(False)
-        Return True
+        Return copiedOK
     End Function
     ''' <summary>
     ''' Counts the cache object's items, not the lookup lists, so it returns 0 until a load has
@@ -553,133 +557,134 @@ Public Class xeroProductCached : Inherits commonEntity
                 Dim SelectedName As String = ""
                 Dim SelectedComp As String = ""
 
-                Dim AccountList As New frmDisplayList3Col
-                AccountList.Initialise("Xero", "Product Code")
-                AccountList.ListViewBox.Items.Clear()
+                Using AccountList As New frmDisplayList3Col
+                    AccountList.Initialise("Xero", "Product Code")
+                    AccountList.ListViewBox.Items.Clear()
 
-                If allowNameSearch And forceDoAFullNameSearch = False Then
+                    If allowNameSearch And forceDoAFullNameSearch = False Then
 
-                    For Each acc In recListIDforSearch
-                        Dim addToList As Boolean = False
-                        If forceDoAFullNameSearch Then
-                            addToList = True
-                        Else
-                            ' For example, typing ab becomes AB and matches a key starting with
-                            ' AB, or any item whose search key contains AB anywhere.
-                            If acc.Key.StartsWith(typedU) Or acc.Value.getSearchKey.Contains(typedU) Then
+                        For Each acc In recListIDforSearch
+                            Dim addToList As Boolean = False
+                            If forceDoAFullNameSearch Then
                                 addToList = True
-                            End If
-                        End If
-
-                        'Is it one we should remove because of the filter.....
-                        If addToList And searchType <> xeroProductItemRecord.type_FilterType.all Then
-                            If searchType = xeroProductItemRecord.type_FilterType.sales And acc.Value.IsSold = False Then addToList = False
-                            If searchType = xeroProductItemRecord.type_FilterType.purchase And acc.Value.IsPurchased = False Then addToList = False
-                        End If
-
-                        If addToList Then
-                            Dim NewCode As String = ""
-
-                            NewCode = acc.Value.Code
-                            ' The first match becomes the pre-selected row and the single-match
-                            ' result. When that item has no Code, its ItemID is returned instead,
-                            ' while the row still shows the empty code.
-                            If totalCount = 0 Then
-                                If NewCode <> "" Then
-                                    SelectedCode = NewCode
-                                Else
-                                    SelectedCode = acc.Value.ItemID
+                            Else
+                                ' For example, typing ab becomes AB and matches a key starting with
+                                ' AB, or any item whose search key contains AB anywhere.
+                                If acc.Key.StartsWith(typedU) Or acc.Value.getSearchKey.Contains(typedU) Then
+                                    addToList = True
                                 End If
-                                SelectedName = acc.Value.getSearchName(searchType)
                             End If
 
-                            Dim newItemToAdd As New System.Windows.Forms.ListViewItem
-                            newItemToAdd.Text = NewCode
-                            If totalCount = 0 Then newItemToAdd.Selected = True
-                            newItemToAdd.SubItems.Add(acc.Value.getSearchName(searchType))
-                            AccountList.ListViewBox.Items.Add(newItemToAdd)
-                            totalCount += 1
+                            'Is it one we should remove because of the filter.....
+                            If addToList And searchType <> xeroProductItemRecord.type_FilterType.all Then
+                                If searchType = xeroProductItemRecord.type_FilterType.sales And acc.Value.IsSold = False Then addToList = False
+                                If searchType = xeroProductItemRecord.type_FilterType.purchase And acc.Value.IsPurchased = False Then addToList = False
+                            End If
 
-                        End If
-                    Next
-                Else
-                    ' Code-only search: keys must start with the typed text, or every code is
-                    ' listed when a full search is forced.
-                    For Each rec As KeyValuePair(Of String, commonEntity.recordClass) In recListCode
-                        Dim addToList As Boolean = False
-                        If forceDoAFullNameSearch Then
-                            addToList = True
-                        Else
-                            If rec.Key.StartsWith(typedU) Then addToList = True
-                        End If
+                            If addToList Then
+                                Dim NewCode As String = ""
 
-                        'Is it one we should remove because of the filter.....
-                        If addToList And searchType <> xeroProductItemRecord.type_FilterType.all Then
-                            If searchType = xeroProductItemRecord.type_FilterType.sales And rec.Value.obj.IsSold = False Then addToList = False
-                            If searchType = xeroProductItemRecord.type_FilterType.purchase And rec.Value.obj.IsPurchased = False Then addToList = False
-                        End If
-
-                        If addToList Then
-                            Dim NewCode As String = ""
-
-                            NewCode = rec.Value.code
-                            If totalCount = 0 Then
-                                If NewCode <> "" Then
-                                    SelectedCode = NewCode
-                                Else
-                                    SelectedCode = rec.Value.obj.ItemID
+                                NewCode = acc.Value.Code
+                                ' The first match becomes the pre-selected row and the single-match
+                                ' result. When that item has no Code, its ItemID is returned instead,
+                                ' while the row still shows the empty code.
+                                If totalCount = 0 Then
+                                    If NewCode <> "" Then
+                                        SelectedCode = NewCode
+                                    Else
+                                        SelectedCode = acc.Value.ItemID
+                                    End If
+                                    SelectedName = acc.Value.getSearchName(searchType)
                                 End If
-                                SelectedName = rec.Value.obj.getSearchName(searchType)
-                            End If
-                            Dim newItemToAdd As New System.Windows.Forms.ListViewItem
-                            newItemToAdd.Text = NewCode
-                            If totalCount = 0 Then newItemToAdd.Selected = True
-                            newItemToAdd.SubItems.Add(rec.Value.obj.getSearchName(searchType))
-                            AccountList.ListViewBox.Items.Add(newItemToAdd)
-                            totalCount += 1
-                        End If
-                    Next
 
-                End If
-                ' Example: if typing WID matches only WIDGET1, this returns WIDGET1, or WIDGET1
-                ' followed by a comma and its name, without any dialog.
-                If totalCount = 1 Then
-                    If andReturnCommaName Then
-                        Return SelectedCode & ", " & SelectedName
+                                Dim newItemToAdd As New System.Windows.Forms.ListViewItem
+                                newItemToAdd.Text = NewCode
+                                If totalCount = 0 Then newItemToAdd.Selected = True
+                                newItemToAdd.SubItems.Add(acc.Value.getSearchName(searchType))
+                                AccountList.ListViewBox.Items.Add(newItemToAdd)
+                                totalCount += 1
+
+                            End If
+                        Next
                     Else
-                        Return SelectedCode
+                        ' Code-only search: keys must start with the typed text, or every code is
+                        ' listed when a full search is forced.
+                        For Each rec As KeyValuePair(Of String, commonEntity.recordClass) In recListCode
+                            Dim addToList As Boolean = False
+                            If forceDoAFullNameSearch Then
+                                addToList = True
+                            Else
+                                If rec.Key.StartsWith(typedU) Then addToList = True
+                            End If
+
+                            'Is it one we should remove because of the filter.....
+                            If addToList And searchType <> xeroProductItemRecord.type_FilterType.all Then
+                                If searchType = xeroProductItemRecord.type_FilterType.sales And rec.Value.obj.IsSold = False Then addToList = False
+                                If searchType = xeroProductItemRecord.type_FilterType.purchase And rec.Value.obj.IsPurchased = False Then addToList = False
+                            End If
+
+                            If addToList Then
+                                Dim NewCode As String = ""
+
+                                NewCode = rec.Value.code
+                                If totalCount = 0 Then
+                                    If NewCode <> "" Then
+                                        SelectedCode = NewCode
+                                    Else
+                                        SelectedCode = rec.Value.obj.ItemID
+                                    End If
+                                    SelectedName = rec.Value.obj.getSearchName(searchType)
+                                End If
+                                Dim newItemToAdd As New System.Windows.Forms.ListViewItem
+                                newItemToAdd.Text = NewCode
+                                If totalCount = 0 Then newItemToAdd.Selected = True
+                                newItemToAdd.SubItems.Add(rec.Value.obj.getSearchName(searchType))
+                                AccountList.ListViewBox.Items.Add(newItemToAdd)
+                                totalCount += 1
+                            End If
+                        Next
+
                     End If
-                End If
-
-                If totalCount > 0 Then
-                    AccountList.Text = WindowTitle
-                    AccountList.SetColWidth(0, "Code", Search_Col1_width)
-                    AccountList.SetColWidth(1, "Name", Search_Col2_width)
-                    AccountList.SetColWidth(2, "", Search_Col3_width)
-
-                    AccountList.enableRefresh()
-                    Dim response As DialogResult = AccountList.ShowDialog()
-
-                    ' Refresh clears everything and sets the force flag, so the next pass of the
-                    ' loop reloads from the server and rebuilds the list. Cancel leaves result
-                    ' empty.
-                    If AccountList.retRefresh Then
-                        ResetAllCache()
-                        forceCacheRefreshOnNextRead()
-                    Else
-                        If AccountList.retOk Then
-                            result = AccountList.ret_Code
-                            If andReturnCommaName Then
-                                ' The name is looked up again by code rather than taken from the
-                                ' chosen row.
-                                result += ", " & getNameByCode(AccountList.ret_Code)
-                            End If
+                    ' Example: if typing WID matches only WIDGET1, this returns WIDGET1, or WIDGET1
+                    ' followed by a comma and its name, without any dialog.
+                    If totalCount = 1 Then
+                        If andReturnCommaName Then
+                            Return SelectedCode & ", " & SelectedName
+                        Else
+                            Return SelectedCode
                         End If
+                    End If
+
+                    If totalCount > 0 Then
+                        AccountList.Text = WindowTitle
+                        AccountList.SetColWidth(0, "Code", Search_Col1_width)
+                        AccountList.SetColWidth(1, "Name", Search_Col2_width)
+                        AccountList.SetColWidth(2, "", Search_Col3_width)
+
+                        AccountList.enableRefresh()
+                        Dim response As DialogResult = AccountList.ShowDialog()
+
+                        ' Refresh clears everything and sets the force flag, so the next pass of the
+                        ' loop reloads from the server and rebuilds the list. Cancel leaves result
+                        ' empty.
+                        If AccountList.retRefresh Then
+                            ResetAllCache()
+                            forceCacheRefreshOnNextRead()
+                        Else
+                            If AccountList.retOk Then
+                                result = AccountList.ret_Code
+                                If andReturnCommaName Then
+                                    ' The name is looked up again by code rather than taken from the
+                                    ' chosen row.
+                                    result += ", " & getNameByCode(AccountList.ret_Code)
+                                End If
+                            End If
+                            Exit Do
+                        End If
+                    Else
                         Exit Do
                     End If
-                Else
-                    Exit Do
-                End If
+                End Using
 
             Loop While (1)
         Catch ex As Exception
@@ -712,6 +717,9 @@ Public Class xeroProductCached : Inherits commonEntity
                                 recListIDforSearch.Remove(searchKey)
                             End If
                             recListID.Remove(ID)
+                        End If
+                        If IsNothing(jsonCacheData) = False AndAlso IsNothing(jsonCacheData.Items) = False Then
+                            jsonCacheData.Items.Remove(ID)
                         End If
                     End SyncLock
                     Return True
