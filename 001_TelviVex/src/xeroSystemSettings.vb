@@ -137,9 +137,6 @@ Public Class xeroSystemSettings
         Dim HaveData As Boolean = False
         Dim count As Long = 0
 
-        recListCode.Clear()
-        recListID.Clear()
-
         Try
             Try
 
@@ -148,6 +145,9 @@ Public Class xeroSystemSettings
                 ' The lock covers the whole read-and-populate sequence, and a Return inside
                 ' SyncLock still releases it.
                 SyncLock lockWhileLoading
+
+                    recListCode.Clear()
+                    recListID.Clear()
 
                     xeroOnLine.visualFeedback.frmStatusShow("Reading " & jsonEndPoint, "")
 
