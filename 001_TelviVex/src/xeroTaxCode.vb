@@ -63,10 +63,11 @@ Public Class xeroTaxCode
 
     ''' <summary>
     ''' Builds a tab-separated table with one header row and one row per cached rate, so it pastes
-    ''' into a spreadsheet as columns. Any exception is swallowed and the function always returns
-    ''' True, so the caller cannot tell whether the clipboard was filled.
+    ''' into a spreadsheet as columns. Any exception is shown to the user and the function returns
+    ''' False, so the caller can tell whether the clipboard was filled.
     ''' </summary>
     Public Function copyToClipBoard() As Boolean
+        Dim copied As Boolean = False
         Try
             LoadRecsIfNeedBe()
             Tools.Visual.HourGlass(True)
@@ -102,12 +103,15 @@ Public Class xeroTaxCode
             Clipboard.SetText(sb.ToString)
             Tools.Visual.HourGlass(False)
             MsgBox("Data is on Clipboard", MsgBoxStyle.Information, ApplicationName)
+            copied = True
         Catch ex As Exception
+            Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
         End Try
         ' Runs after the Try as well, so the hourglass is cleared even when an exception skipped
         ' the call inside it.
         Tools.Visual.HourGlass(False)
-        Return True
+        Return copied
     End Function
 
     ''' <summary>
@@ -489,6 +493,7 @@ Public Class xeroTaxCode
                 If RecAcccodeCnt = 1 Then
                     'Only one record found, return it
                     RetStr = SelectedAccName
+                    frmWin.Dispose()
                     Return RetStr
                 ElseIf RecAcccodeCnt > 0 Then
                     ' Display the List of records found
@@ -506,6 +511,7 @@ Public Class xeroTaxCode
                     If frmWin.retRefresh Then
                         ResetAllCache()
                         forceCacheRefreshOnNextRead()
+                        frmWin.Dispose()
                         Continue Do
                     End If
 
@@ -606,6 +612,7 @@ Public Class xeroTaxCode
                     If frmWin.retRefresh Then
                         Call ResetAllCache()
                         Call forceCacheRefreshOnNextRead()
+                        frmWin.Dispose()
                         Continue Do
                     End If
                     If frmWin.retOk Then
@@ -620,6 +627,7 @@ Public Class xeroTaxCode
 
                 End If
             End If
+            frmWin.Dispose()
             frmWin = Nothing
             Exit Do
 
@@ -837,6 +845,7 @@ Public Class xeroTaxCode
         ' The code to post starts as "NONE" and changes only when a rate is actually looked up. A
         ' manual tax amount, an unknown tax type, or an invalid code therefore all post "NONE".
         TLTaxCodeToPost = "NONE"
+        Dim calcError As String = ""
 
         ' Assign tax code if not entered on the line
         '-------------------------------------------
@@ -892,7 +901,7 @@ Public Class xeroTaxCode
                     TLDisplayTax = globals.xeroOnLine.curDB.roundDp(calculateExclusiveTax(TaxCode,
                                                                 TLTaxCodeToPost,
                                                                 TLAmount,
-                                                                DataErrorText,
+                                                                calcError,
                                                                 appendToEndOfError), 4)
                     TLDisplayNett = TLAmount ' Nett is here
                     TLDisplayGross = TLDisplayNett + TLDisplayTax
@@ -914,7 +923,7 @@ Public Class xeroTaxCode
                 TLDisplayTax = globals.xeroOnLine.curDB.roundDp(calculateInclusiveTax(TaxCode,
                                                              TLTaxCodeToPost,
                                                              TLDisplayGross,
-                                                             DataErrorText,
+                                                             calcError,
                                                              appendToEndOfError), 4)
                 TLDisplayNett = TLDisplayGross - TLDisplayTax
 
@@ -927,6 +936,11 @@ Public Class xeroTaxCode
                 TLDisplayTax = 0
                 TLDisplayGross = TLAmount
         End Select
+        If calcError <> "" Then
+            DataErrorText = calcError
+            Return False
+        End If
+        Return True
     End Function
 
     ''' <summary>
@@ -1021,11 +1035,11 @@ Public Class xeroTaxCode
             Dim lngRate As Double = rec.Rate
             If lngRate <> 0 Then
                 If rec.IsCompound Then
-                    ' A compound component works from the gross minus the tax found so far. A
-                    ' plain component always works from the full gross.
-                    TaxRate += calcInclusiveTax(lngRate, Amount - TaxRate)
+                    ' Each component's share is worked out on a net of 1, as in
+                    ' calculateExclusiveTax, and the combined share is then taken out of the gross.
+                    TaxRate += calcExclusiveTax(lngRate, 1 + TaxRate)
                 Else
-                    TaxRate += calcInclusiveTax(lngRate, Amount)
+                    TaxRate += calcExclusiveTax(lngRate, 1)
                 End If
             Else
                 TaxRate = 0
@@ -1033,7 +1047,7 @@ Public Class xeroTaxCode
             End If
         Next
 
-        Return TaxRate
+        Return calcInclusiveTax(TaxRate * 100, Amount)
 
     End Function
 
