@@ -26,7 +26,7 @@ Public Class xeroTokenServerStore
         tempID = _tempID
         ' A token held back earlier is sent now, after the fields above are filled, and is then
         ' cleared so it is not replayed on a later setVars call.
-        If sendWhenSet <> "" Then
+        If sendWhenSet <> "" And custID <> 0 Then
             sendToken(sendWhenSet)
             sendWhenSet = ""
         End If
