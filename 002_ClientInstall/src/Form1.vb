@@ -30,7 +30,7 @@ Public Class Form1
 
             ' Running file counter, passed ByRef through every syncFolder call, so the progress
             ' bar and the final logged count accumulate across all folders.
-            Dim r As Long = 1
+            Dim r As Long = 0
             Me.ProgressBar1.Visible = True
             Me.ProgressBar1.Value = 0
 
