@@ -108,9 +108,12 @@ DoOver:
 
             Dim tl As Long = 0
             tl = 10
+            For Each v As Long In DirectList.Values
+                If v > tl Then tl = v
+            Next
 
-            ' Walks scores from 10 down to 1 and adds the entries whose score equals the current
-            ' one, so the list comes out highest score first.
+            ' Walks scores from the highest score down to 1 and adds the entries whose score equals
+            ' the current one, so the list comes out highest score first.
             Do
                 For Each kvp As KeyValuePair(Of String, Long) In DirectList
 
@@ -297,10 +300,10 @@ DoOver:
         End If
 
         Try
-            Dim AccountsAppVersion As Long = 26
+            Dim AccountsAppVersion As Long = 33
             Dim sdo As Object
             Dim EnumAllAccounts As Object
-            ' Counts down from 26 and stops at the first version that yields an engine; if none
+            ' Counts down from 33 and stops at the first version that yields an engine; if none
             ' does down to 17, sdo stays Nothing and the user is asked whether the package is
             ' installed.
             Do
@@ -340,7 +343,7 @@ DoOver:
                             AddFolderToList(AccountsFileName, 2)
                         Else
                             AddFolderToList(AccountsFileName)
-                            If InStr(ListOfNetworkDrivesUsed, Left(AccountsFileName, 1), CompareMethod.Text) > 0 Then
+                            If InStr(ListOfNetworkDrivesUsed, Left(AccountsFileName, 1), CompareMethod.Text) = 0 Then
                                 ListOfNetworkDrivesUsed &= Left(AccountsFileName, 1)
                             End If
                         End If
@@ -392,7 +395,7 @@ DoOver:
         p &= "\" & folderName
         ' Joining a root such as "Z:\" with "\" doubles the separator, which this collapses to
         ' one.
-        p = p.Replace("\\", "\")
+        p = Left(p, 2) & Mid(p, 3).Replace("\\", "\")
         If My.Computer.FileSystem.DirectoryExists(p) Then
 
 
