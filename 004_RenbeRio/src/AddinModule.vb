@@ -1127,6 +1127,7 @@ Public Class AddinModule
             Call Globals.templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnClearButton)
 
             Call Globals.SetInhibitEvent(False)
+            Call Globals.windowManager.AllHide(False)
         End Try
 
     End Sub
@@ -1354,13 +1355,13 @@ Public Class AddinModule
             If My.Computer.Keyboard.ShiftKeyDown Then
                 ' move back one
                 NewRange = Globals.Tools.Text.extractLastWord(Left(HeaderCursorPath, checkPos - 1), ",", 0)
-                ' An empty result means the previous cell was the first stop. The whole path is
-                ' then passed to extractCode instead.
+                ' An empty result means the previous cell was the first stop. The last stop of the
+                ' whole path is then taken instead.
                 If NewRange = "" Then
 
                     ' move to end of list of stops
                     NewRange = Globals.Tools.Text.extractCode(HeaderCursorPath, True, ",")
-                    NewRange = Globals.Tools.Text.extractCode(HeaderCursorPath, False, ",")
+                    NewRange = Globals.Tools.Text.extractLastWord(Left(HeaderCursorPath, Len(HeaderCursorPath) - 1), ",", 0)
                 End If
             Else
                 ' move next one
@@ -1668,6 +1669,7 @@ Public Class AddinModule
             Call Globals.templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnImportButton)
 
             Call Globals.SetInhibitEvent(False)
+            Call Globals.windowManager.AllHide(False)
         End Try
 
     End Sub
