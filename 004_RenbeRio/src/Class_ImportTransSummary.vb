@@ -320,7 +320,7 @@ Public Class ImportTransSummary
                 Dim s_Cost As Double = .SktCost
                 ' Margin is a percentage of the sale. A net of 200 with a cost of 150 gives (200 -
                 ' 150) / 200 * 100 = 25.
-                Dim Margin As Double = (netAmount - s_Cost) / netAmount * 100
+                Dim Margin As Double = If(netAmount <> 0, (netAmount - s_Cost) / netAmount * 100, 0)
                 TotalNetAmount = TotalNetAmount + netAmount
                 costNetAmount = costNetAmount + s_Cost
                 TotalTaxAmount = TotalTaxAmount + taxAmount
@@ -359,7 +359,7 @@ Public Class ImportTransSummary
         ' The total margin is worked out from the summed figures, not by averaging the line
         ' margins. Lines of (sale 100, cost 50) at 50% and (300, 270) at 10% give (400 - 320) /
         ' 400 * 100 = 20, not 30.
-        Dim totalMargin As Double = (TotalNetAmount - costNetAmount) / TotalNetAmount * 100
+        Dim totalMargin As Double = If(TotalNetAmount <> 0, (TotalNetAmount - costNetAmount) / TotalNetAmount * 100, 0)
 
 
         If salesSide Then
@@ -401,9 +401,9 @@ Public Class ImportTransSummary
 End Class
 
 ''' <summary>
-''' Sums quantity, cost and sale per stock code, project and cost code, and keeps a sticky error
-''' flag. It draws them with or without the project and cost-code columns. Each line's cost and sale
-''' are its quantity multiplied by the stored figure.
+''' Sums quantity per stock code, project and cost code, keeps a quantity-weighted cost and sale,
+''' and a sticky error flag. It draws them with or without the project and cost-code columns. Each
+''' line's cost and sale are its quantity multiplied by the stored figure.
 ''' </summary>
 Public Class ImportTransSummaryADJ
 
@@ -424,15 +424,18 @@ Public Class ImportTransSummaryADJ
     End Sub
 
     Public Sub AddItem(ByVal _StockCode As String, ByVal _Qty As Double, ByVal _Cost As Double, ByVal _Sale As Double, ByVal _Job As String, ByVal _CostCode As String, ByVal ErrorFlg As Boolean)
-        ' The three strings are joined directly with no separator. StockCode "AB", job "" and cost
-        ' code "C" give the key "ABC".
-        Dim strKey As String = _StockCode & _Job & _CostCode
+        ' The three strings are joined with a null-character separator, so StockCode "AB", job ""
+        ' and cost code "C" give a different key from StockCode "A", job "B" and cost code "C".
+        Dim strKey As String = _StockCode & vbNullChar & _Job & vbNullChar & _CostCode
 
         If summaryList.ContainsKey(strKey) Then
             With summaryList(strKey)
-                .Qty += _Qty
-                .Cost += _Cost
-                .Sale += _Sale
+                Dim newQty As Double = .Qty + _Qty
+                If newQty <> 0 Then
+                    .Cost = (.Qty * .Cost + _Qty * _Cost) / newQty
+                    .Sale = (.Qty * .Sale + _Qty * _Sale) / newQty
+                End If
+                .Qty = newQty
                 ' Once any entry for a key arrives with ErrorFlg True, the record stays True.
                 ' Later entries with False never clear it.
                 If ErrorFlg Then .ErrorFlg = ErrorFlg
@@ -471,7 +474,7 @@ Public Class ImportTransSummaryADJ
 
         For Each kvp As KeyValuePair(Of String, recordCrDb) In summaryList
             With kvp.Value
-                ' The line cost is the accumulated Qty times the accumulated Cost, and sale works
+                ' The line cost is the accumulated Qty times the qty-weighted Cost, and sale works
                 ' the same way. A single entry of Qty 4 and Cost 2.5 shows 10, and the totals add
                 ' these products.
                 TotalCostAmount = TotalCostAmount + (.Qty * .Cost)
@@ -506,7 +509,7 @@ Public Class ImportTransSummaryADJ
             With kvp.Value
                 TotalCostAmount = TotalCostAmount + (.Qty * .Cost)
                 TotalSaleAmount = TotalSaleAmount + (.Qty * .Sale)
-                html.TableRow(" &nbsp;&nbsp;&nbsp;&nbsp; " & .StockCode, Format(.Qty, PriceMask), Format(.Qty * .Cost, PriceMask), Format(.Qty * .Sale, PriceMask), "", "", "", "", "", "", .ErrorFlg)
+                html.TableRow(" &nbsp;&nbsp;&nbsp;&nbsp; " & .StockCode, Format(.Qty, QtyMask), Format(.Qty * .Cost, PriceMask), Format(.Qty * .Sale, PriceMask), "", "", "", "", "", "", .ErrorFlg)
             End With
         Next
         ' The Totals row leaves the Qty cell blank and fills only the cost and sale columns.
