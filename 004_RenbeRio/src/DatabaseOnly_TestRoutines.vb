@@ -140,9 +140,9 @@ Public Class zTestDatabaseSundryItems
 
             Select Case Tag.DataTypeID
 
-                ' Only tText is treated as text here; tMemo is not listed, so a memo tag returns
-                ' an empty string from this method.
-                Case dataType.tText
+                ' Memo values are handled as text here, the same as in AddSQLfield.
+                Case dataType.tText,
+                     dataType.tMemo
 
                     '================================================================================================ Text
                     LastErrorPosition2 = "UpdateSQLfield : Text : " & Tag.PostransName & " : " & Tag.SQLName & " = " & ValueToSave
