@@ -98,7 +98,7 @@ Public Class RenbeRioClass
                 Dim devMachine As Boolean = False
                 devMachine = Globals.runningOnDevMachine
                 If qboOnLine.initialise(ApplicationName, My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Add-in Express", settings.CacheDirectory, devMachine, Not Globals.runningOnDevMachine, Tools.Registry.getLocalUser("Software\" & settings.settingsInRegistery & "\Settings", "XeroServer", "")) = False Then
-                    MsgBox("Failed to initialise Error QBO:" & xeroOnLine.getLastErrorMessage)
+                    MsgBox("Failed to initialise Error QBO:" & qboOnLine.getLastErrorMessage)
                 Else
                     Return True
                 End If
@@ -221,6 +221,7 @@ Public Class RenbeRioClass
                     ' written to cells A1, A13 and A14 and made current. The method then returns
                     ' True without calling ChangeOrOpenCompany again.
                     If askLoginAgain = False Then
+                        askLoginAgain = True
 
                         ' Here the position marker holds guidance text for the user, not a code
                         ' location.
