@@ -64,7 +64,7 @@ Public Class frmTagsWindow
         TabPage2.Text = templateStructure.Tab3
         TabPage3.Text = templateStructure.Tab2
 
-        DontAllowTab3InLines = False
+        DontAllowTab3InLines = ""
         If templateStructControl.IsTransactionTemplate() Then
             DontAllowTab3InLines = "These Tags should be placed in the Header of the transaction."
 
@@ -136,8 +136,8 @@ Public Class frmTagsWindow
     ''' <summary>
     ''' Builds two comma-terminated strings from the chosen list's selection. The raw item texts go
     ''' to DesignWindowInsertTagsSelected. The trimmed codes from ExtractCode are used only for the
-    ''' header-tag test. Any exception is swallowed, and the property panel is refreshed afterward
-    ''' in either case.
+    ''' header-tag test. Any exception is shown in a message box, and the property panel is
+    ''' refreshed afterward in either case.
     ''' </summary>
     Sub insertTags(ListNo As Long)
         Try
@@ -216,8 +216,9 @@ Public Class frmTagsWindow
                 templateStructControl.ChgSheetDesignContentsHasChanged()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
         End Try
-        ' Runs even after a swallowed exception, so the panel always reflects the cell that is
+        ' Runs even after a reported exception, so the panel always reflects the cell that is
         ' active now.
         updateCurrentCellProp()
     End Sub
@@ -256,22 +257,26 @@ Public Class frmTagsWindow
         ' With no resolver, XmlDocument does not fetch external DTDs or entities while loading the
         ' file.
         XmlDoc.XmlResolver = Nothing
-        XmlDoc.Load(configFileHelpfile)
-        Dim nodes As Xml.XmlNodeList
-        ' Each /dataroot/zzzExportHelp record pairs a TYPEId with a URL. The match ignores case
-        ' because both sides are upper-cased. The loop does not stop at a match, so the last
-        ' matching record wins.
-        nodes = XmlDoc.DocumentElement.SelectNodes(xmlTablePrefx & xmlTableName)
-        Dim DataEntryCode As String = ""
-        Dim NewHeaderId As String = ""
-        Dim NewNumber As String = ""
-        For Each n As Xml.XmlNode In nodes
-            Dim NewCode As String = UCase(n.SelectSingleNode("TYPEId").InnerText)
-            If NewCode = TypeName Then
-                Dim NewUrl As String = n.SelectSingleNode("URL").InnerText
-                configFileURL1 = NewUrl
-            End If
-        Next
+        Try
+            XmlDoc.Load(configFileHelpfile)
+            Dim nodes As Xml.XmlNodeList
+            ' Each /dataroot/zzzExportHelp record pairs a TYPEId with a URL. The match ignores case
+            ' because both sides are upper-cased. The loop does not stop at a match, so the last
+            ' matching record wins.
+            nodes = XmlDoc.DocumentElement.SelectNodes(xmlTablePrefx & xmlTableName)
+            Dim DataEntryCode As String = ""
+            Dim NewHeaderId As String = ""
+            Dim NewNumber As String = ""
+            For Each n As Xml.XmlNode In nodes
+                Dim NewCode As String = UCase(n.SelectSingleNode("TYPEId").InnerText)
+                If NewCode = TypeName Then
+                    Dim NewUrl As String = n.SelectSingleNode("URL").InnerText
+                    configFileURL1 = NewUrl
+                End If
+            Next
+        Catch ex As Exception
+            configFileURL1 = ""
+        End Try
 
         Try
             If configFileURL1 <> "" Then
