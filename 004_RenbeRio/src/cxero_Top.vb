@@ -103,14 +103,14 @@ Public Class xero_Top : Inherits zTransactionFunctions
 
         ' Both validation failures return before any posting, caching or company change is
         ' done.
-        If Not transFunctions.CheckSheetValidation() Then Exit Sub
+        If Not transFunctions.CheckSheetValidation() Then windowManager.frmStatusClose() : Exit Sub
 
         Dim glDateColPos As Long = 0
         Dim glAccColPos As Long = 0
         Dim glAmountColPos As Long = 0
         Dim ConfirmHeader As Integer = 0
         LastErrorPosition2 = "Import_Transaction stage 15"
-        If Not transHeaderMappings.validateHeaderTags() Then Exit Sub
+        If Not transHeaderMappings.validateHeaderTags() Then windowManager.frmStatusClose() : Exit Sub
 
         LastErrorPosition2 = "Import_Transaction stage 20"
         ' A 0 result means no posted-status column, which skips the block search further down.
