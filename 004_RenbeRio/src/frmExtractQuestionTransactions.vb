@@ -34,12 +34,13 @@ Public Class frmExtractQuestionTransactions
 
     ''' <summary>
     ''' Saves the control states, then takes code and description from the selected row; MultiSelect
-    ''' is off, so the loop sees at most one row. ans is never changed, so the result is always
-    ''' False.
+    ''' is off, so the loop sees at most one row. The result is True only when a row was
+    ''' selected.
     ''' </summary>
     Public Function Selected() As Boolean
         LoadOrSaveFormText(-1)
         Dim ans As Boolean = False
+        ret_Code = ""
         Dim item As ListViewItem
         For Each item In ListViewBox.SelectedItems
 
@@ -58,6 +59,7 @@ Public Class frmExtractQuestionTransactions
             ret_CheckCategoryIncludeNos = CheckCategoryIncludeNos.Checked
             ret_CheckWritePriceListPrice = CheckWritePriceListPrice.Checked
             retOK = True
+            ans = True
         End If
 
         Return ans
@@ -87,8 +89,8 @@ Public Class frmExtractQuestionTransactions
             End If
         End If
 
-        ' Selected returns False here, so "#OK" replaces the "True" text it stored.
-        If Not Selected() Then
+        ' Selected returns True when a row was chosen, so "#OK" replaces the "True" text it stored.
+        If Selected() Then
             retOK = "#OK"
             Me.Hide()
         End If
