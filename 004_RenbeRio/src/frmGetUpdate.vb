@@ -276,12 +276,12 @@ Public Class frmGetUpdate
                         dFileName = Tools.Text.ExtractCode(fileAllNames, True, ",")
                         Do While dFileName <> ""
 
-                            ' FileN is reused as a year counter. A name that contains "_" plus a
+                            ' FileN is reused as a year counter. A name that contains "50_" plus a
                             ' year from ten years ago to next year has "50_" plus that year
                             ' removed, so "Setup50_YYYY.msi" becomes "Setup.msi". Any local file
                             ' that already has the new name is deleted first.
                             For FileN = Year(Now) - 10 To Year(Now) + 1
-                                If InStr(dFileName, "_" & FileN, CompareMethod.Text) Then
+                                If InStr(dFileName, "50_" & FileN, CompareMethod.Text) Then
                                     Dim newName = dFileName.Replace("50_" & FileN, "")
                                     If My.Computer.FileSystem.FileExists(settings.LocalWokingDirectory & "\" & newName) Then
 
@@ -387,7 +387,7 @@ Public Class frmGetUpdate
 
     ''' <summary>
     ''' Requires admin rights, then asks once for all network users. Any file error after that is
-    ''' swallowed silently.
+    ''' shown to the user.
     ''' </summary>
     Private Sub Button5_Click(sender As Object, e As EventArgs)
 
@@ -427,6 +427,8 @@ Public Class frmGetUpdate
                 End If
 
             Catch ex As Exception
+
+                MsgBox("Roll back failed: " & ex.Message, MsgBoxStyle.Critical, Globals.ApplicationName)
 
             End Try
 
