@@ -137,9 +137,9 @@ Public Class frmHelp
       tempString = xmlTagsLine.SelectSingleNode("CellCommentWebSite").InnerText
       Dim CatCode As String = Trim(Tools.Text.ExtractCode(tempString, True, "|"))
 
-      ' Seen codes are kept as one comma-joined string and tested by substring, ignoring case. A
-      ' code contained within an earlier code is therefore also treated as seen.
-      If InStr(PrevCatList, CatCode, CompareMethod.Text) = 0 Then
+      ' Seen codes are kept as one comma-joined string and tested as whole comma-delimited
+      ' entries, ignoring case.
+      If InStr(PrevCatList & ",", "," & CatCode & ",", CompareMethod.Text) = 0 Then
         ' Codes of 10 characters or fewer are recorded as seen but never listed. Listed lines
         ' carry the full CellCommentWebSite text after the "|".
         If Len(CatCode) > 10 Then
@@ -235,6 +235,8 @@ Public Class frmHelp
     Dim IndexFilename As String = settings.LocalTagsDirectory + "\AExamples.xml"
 
     ValidExampleSelected = False
+    LastSelectedFilename = ""
+    LastSelectedsheetname = ""
     ' The notes label is cleared first, so an example without Notes leaves it blank.
     txtLine2.Text = ""
     Dim Code As String = "zzzExportExamples"
@@ -293,11 +295,12 @@ Public Class frmHelp
       idNumber = ConvertStringToDouble(tempstring)
 
       ' For the "|-1" line, Exit Sub skips the validity check at the end, so ValidHelpSelected
-      ' keeps its earlier value.
+      ' is set here instead.
       If idNumber = -1 Then
         'Hack to bring up explanation of specific sheet
         Dim PagePath As String = templateStructControl.scanForHelpWebPage(False)
         LastSelectedURL = PagePath
+        ValidHelpSelected = (LastSelectedURL <> "")
         Exit Sub
 
       End If
