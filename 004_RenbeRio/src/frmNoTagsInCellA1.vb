@@ -252,6 +252,8 @@ Public Class frmNoTagsInCellA1
         ID = Globals.ConvertStringToDouble(simpleTextLine1)
 
         ValidExampleSelected = False
+        LastSelectedFilename = ""
+        LastSelectedsheetname = ""
         Me.txtLine2.Text = ""
         Dim filename As String
         Dim tagname As String
@@ -290,7 +292,7 @@ Public Class frmNoTagsInCellA1
                     LastSelectedFilename = Filename1
                 End If
 
-                ' An empty Sheet does not overwrite the name stored by an earlier selection.
+                ' An empty Sheet leaves the sheet name blank for this selection.
                 If Sheet <> "" Then
                     LastSelectedsheetname = Sheet
                 End If
