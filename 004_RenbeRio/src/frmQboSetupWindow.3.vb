@@ -276,6 +276,8 @@ Partial Public Class frmQboSetupWindow
             MsgBox("ErrorMessage: " & Err.Description & vbCrLf & vbCrLf &
                    "At Position " & LastErrorPosition & ":" & LastErrorPosition2, MsgBoxStyle.Critical, ApplicationName)
             Tools.logs.LogErrorMessage("ErrorMessage: " & Err.Description & " At Position " & LastErrorPosition & ":" & LastErrorPosition2)
+        Finally
+            If _SaveFlg Then SetInhibitEvent(False)
         End Try
     End Sub
 
