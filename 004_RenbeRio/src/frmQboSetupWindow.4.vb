@@ -104,8 +104,8 @@ Partial Public Class frmQboSetupWindow
         ' column 2 and stores "B5".
         If ReturnOnlyColRef Then
             excelHelper.ActiveSheetSelectCellRef(row, col + 1)
-            ' Strings.Left takes only the first character of the address as the column reference.
-            fieldText = Strings.Left(sref, 1)
+            ' The leading letters of the address are taken as the column reference.
+            fieldText = Regex.Match(sref, "[A-Za-z]+").Value
         Else
             excelHelper.ActiveSheetSelectCellRef(row + 1, col)
             fieldText = sref
@@ -229,9 +229,9 @@ Partial Public Class frmQboSetupWindow
         ElseIf frmSetupTrackColumnMovement Then
             currentText = txtA67.Text
             If currentText = "" Then
-                txtA67.Text = Strings.Left(address, 1)
+                txtA67.Text = Regex.Match(address, "[A-Za-z]+").Value
             Else
-                txtA67.Text = currentText & "," & Strings.Left(address, 1)
+                txtA67.Text = currentText & "," & Regex.Match(address, "[A-Za-z]+").Value
             End If
 
         End If
@@ -291,9 +291,9 @@ Partial Public Class frmQboSetupWindow
                 SetInhibitEvent(False)
                 Button62.Text = "Stop"
 
-                ' Seeds the path with the first character of the active cell's address, for
+                ' Seeds the path with the column letters of the active cell's address, for
                 ' example "C" from "C7".
-                txtA67.Text = Strings.Left(excelHelper.ActiveGetCellAddress, 1)
+                txtA67.Text = Regex.Match(excelHelper.ActiveGetCellAddress, "[A-Za-z]+").Value
 
             Else
                 frmSetupTrackColumnMovement = False
@@ -328,7 +328,7 @@ Partial Public Class frmQboSetupWindow
     ''' Picks the company for the connection. It refuses when the multi-post company list in txtA5
     ''' is non-empty, because that list decides the company. The branch is chosen by
     ''' settings.AccountsAppID; any other ID changes nothing except the state refresh. Errors are
-    ''' swallowed, and an error also skips SetCompanyConnectionsTxtState.
+    ''' shown in a message box before the state refresh.
     ''' </summary>
     Sub changeCompany(forceXeroLogOnAnPermissions As Boolean)
 
@@ -373,7 +373,8 @@ Partial Public Class frmQboSetupWindow
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            SetCompanyConnectionsTxtState()
         End Try
 
 
@@ -653,16 +654,17 @@ Partial Public Class frmQboSetupWindow
 
     Private Sub Button12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button12.Click
         Dim open As New FolderBrowserDialog
-        ' The dialog result is not checked, and SelectedPath is copied into txtA28 whichever way
-        ' the dialog closes.
-        open.ShowDialog()
-        txtA28.Text = open.SelectedPath
+        ' SelectedPath is copied into txtA28 only when the dialog is confirmed.
+        If open.ShowDialog() = DialogResult.OK Then
+            txtA28.Text = open.SelectedPath
+        End If
     End Sub
 
     Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
         Dim open As New FolderBrowserDialog
-        open.ShowDialog()
-        txtA30.Text = open.SelectedPath
+        If open.ShowDialog() = DialogResult.OK Then
+            txtA30.Text = open.SelectedPath
+        End If
     End Sub
 
     Private Sub txtSmallHelp2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtSmallHelp2.Click
@@ -689,8 +691,9 @@ Partial Public Class frmQboSetupWindow
     Private Sub Button19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button19.Click
         ' Same pattern as Button12_Click, writing the chosen folder into InpRegisterPath.
         Dim open As New FolderBrowserDialog
-        open.ShowDialog()
-        InpRegisterPath.Text = open.SelectedPath
+        If open.ShowDialog() = DialogResult.OK Then
+            InpRegisterPath.Text = open.SelectedPath
+        End If
 
     End Sub
 
@@ -799,6 +802,7 @@ Partial Public Class frmQboSetupWindow
 
     Private Sub SdfsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SdfsToolStripMenuItem.Click
         templateStructure.TagsUpdate()
+        StopRecord()
         Me.Hide()
     End Sub
 
