@@ -113,7 +113,7 @@ Partial Public Class frmQboSetupWindow
 
         End If
 
-
+        Me.Show()
     End Sub
 
     Private Sub Button32_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button32.Click
