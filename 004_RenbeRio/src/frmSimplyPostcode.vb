@@ -17,6 +17,7 @@ Public Class frmSimplyPostcode
     ''' DataKey goes into every lookup call, so the caller must set it before the first search.
     ''' </summary>
     Public DataKey As String = ""
+    Private LastSearchedPostcode As String = ""
     Private LinkToBuyMoreCredits = "http://www.simplypostcode.com/"
     ''' <summary>
     ''' One lookup object serves the whole form, so the title bar and the message boxes always show
@@ -69,6 +70,7 @@ Public Class frmSimplyPostcode
         ' Clearing first keeps old results out, and an empty list after a failed lookup makes the
         ' next Enter search again.
         ListBox1.Items.Clear()
+        LastSearchedPostcode = InpPostcode.Text
         With PostcodeSearch
             If .GetFullAddressToList(DataKey, InpPostcode.Text, ListBox1) = True Then
                 LinkTOBuyMore.Visible = True
@@ -99,21 +101,20 @@ Public Class frmSimplyPostcode
                 ret_County = .Address_County
                 ret_Postcode = .Address_Postcode
                 ret_Country = .Address_Country
+                ret_OK = True
+                Me.Hide()
             Else
                 MsgBox(.General_credits_display_text & vbCrLf & .General_errormessage, vbCritical + vbOKOnly, ApplicationName)
             End If
             Me.Text = "Simply Postcode Lookup : " & .General_credits_display_text
         End With
 
-        ret_OK = True
-        Me.Hide()
-
     End Sub
 
     Private Sub InpPostcode_LostFocus(sender As Object, e As EventArgs) Handles InpPostcode.LostFocus
-        ' Leaving the box with more than five characters searches at once, e.g. "AB12CD" (6)
-        ' searches but "AB12" does not.
-        If Len(InpPostcode.Text) > 5 Then
+        ' Leaving the box with more than five characters searches at once unless that text was
+        ' just searched, e.g. "AB12CD" (6) searches but "AB12" does not.
+        If Len(InpPostcode.Text) > 5 And InpPostcode.Text <> LastSearchedPostcode Then
             search()
         End If
 
