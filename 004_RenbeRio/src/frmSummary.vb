@@ -44,26 +44,28 @@ Public Class frmSummary
     End Sub
 
     Private Sub ButtonMinus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMinus.Click
-        ' With original 10.00 and limit 0.05, the warning shows only when the amount equals 9.95;
-        ' the decrement below still runs.
-        If grossAmnountForAdjustment = grossAmnountForAdjustmentOriginalValue - grossAmnountForAdjustmentLimit Then
+        ' With original 10.00 and limit 0.05, the warning shows once the amount reaches 9.95;
+        ' the decrement below is then skipped.
+        If Math.Round(grossAmnountForAdjustment, 2) <= Math.Round(grossAmnountForAdjustmentOriginalValue - grossAmnountForAdjustmentLimit, 2) Then
             MsgBox("The maximum you are allowed to adjust is " & grossAmnountForAdjustmentLimit & " peance", MsgBoxStyle.Critical, ApplicationName)
+            Exit Sub
         End If
-        grossAmnountForAdjustment = grossAmnountForAdjustment - 0.01
+        grossAmnountForAdjustment = Math.Round(grossAmnountForAdjustment - 0.01, 2)
         updateGrossAmnountForAdjustmentTxt()
     End Sub
 
     Private Sub ButtonPlus_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonPlus.Click
-        If grossAmnountForAdjustment = grossAmnountForAdjustmentOriginalValue + grossAmnountForAdjustmentLimit Then
+        If Math.Round(grossAmnountForAdjustment, 2) >= Math.Round(grossAmnountForAdjustmentOriginalValue + grossAmnountForAdjustmentLimit, 2) Then
             MsgBox("The maximum you are allowed to adjust is " & grossAmnountForAdjustmentLimit & " peance", MsgBoxStyle.Critical, ApplicationName)
+            Exit Sub
         End If
-        grossAmnountForAdjustment = grossAmnountForAdjustment + 0.01
+        grossAmnountForAdjustment = Math.Round(grossAmnountForAdjustment + 0.01, 2)
         updateGrossAmnountForAdjustmentTxt()
     End Sub
 
     Public Sub updateGrossAmnountForAdjustmentTxt()
-        ' Appends the Double's default text form, so prefix "Gross: " and 12.5 show "Gross: 12.5".
-        LabelGross.Text = grossAmnountForAdjustmentTxt & grossAmnountForAdjustment
+        ' Appends the Double with two decimals, so prefix "Gross: " and 12.5 show "Gross: 12.50".
+        LabelGross.Text = grossAmnountForAdjustmentTxt & grossAmnountForAdjustment.ToString("0.00")
     End Sub
 
     Private Sub ButtonReview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonReview.Click
