@@ -63,7 +63,7 @@ Public Class frmTaskPainDesign
         TabPage1.Text = templateStructure.Tab1
         TabPage2.Text = templateStructure.Tab3
         TabPage3.Text = templateStructure.Tab2
-        DontAllowTab3InLines = False
+        DontAllowTab3InLines = ""
 
 
         If templateStructControl.IsTransactionTemplate = True Then DontAllowTab3InLines = "These Tags should be placed in the Header of the transaction."
@@ -98,7 +98,7 @@ Public Class frmTaskPainDesign
     ''' <summary>
     ''' Builds cListText from the raw item texts and cListNameText from their trimmed codes, both
     ''' comma-terminated. For example, selecting items X and Y gives "X,Y,". Any exception is
-    ''' swallowed, so a failed insert leaves the sheet unmarked.
+    ''' shown in a message box, and a failed insert leaves the sheet unmarked.
     ''' </summary>
     Public Sub insertTags(ByVal ListNo As Long)
         Try
@@ -170,6 +170,7 @@ Public Class frmTaskPainDesign
                 templateStructControl.ChgSheetDesignContentsHasChanged()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
         End Try
     End Sub
 
@@ -208,21 +209,21 @@ Public Class frmTaskPainDesign
         Dim url As String = "" : Dim htm As String = settings.LocalTagsDirectory & "\AHelp.xml"
         Dim dataRoot As String = "zzzExportHelp"
         Dim counter As Long = 0
-        Dim doc As New Xml.XmlDocument
-        doc.Load(htm)
-        Dim listRows As Xml.XmlNodeList = doc.DocumentElement.SelectNodes("/dataroot/" & dataRoot)
-        Dim cHelpID As String = "", cHelpName As String = "", cTopHToC As String = ""
-        ' The loop does not stop at a match, so if several rows match, the URL of the last one is
-        ' used.
-        For Each xnodeRow As Xml.XmlNode In listRows
-            Dim xnodeVal As Xml.XmlNode = xnodeRow.SelectSingleNode("TYPEId")
-            Dim cHelpIDtest As String = xnodeVal.InnerText
-            If cHelpIDtest = templateStructControl.GetCurrentAlCell() Then
-                Dim cURL As String = xnodeRow.SelectSingleNode("URL").InnerText
-                url = cURL
-            End If
-        Next
         Try
+            Dim doc As New Xml.XmlDocument
+            doc.Load(htm)
+            Dim listRows As Xml.XmlNodeList = doc.DocumentElement.SelectNodes("/dataroot/" & dataRoot)
+            Dim cHelpID As String = "", cHelpName As String = "", cTopHToC As String = ""
+            ' The loop does not stop at a match, so if several rows match, the URL of the last one is
+            ' used.
+            For Each xnodeRow As Xml.XmlNode In listRows
+                Dim xnodeVal As Xml.XmlNode = xnodeRow.SelectSingleNode("TYPEId")
+                Dim cHelpIDtest As String = xnodeVal.InnerText
+                If cHelpIDtest = templateStructControl.GetCurrentAlCell() Then
+                    Dim cURL As String = xnodeRow.SelectSingleNode("URL").InnerText
+                    url = cURL
+                End If
+            Next
             If url <> "" Then
                 ' Every '#' is stripped so that the single "#tags" anchor added below is the only
                 ' fragment.
