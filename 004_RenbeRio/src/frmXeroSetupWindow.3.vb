@@ -9,7 +9,7 @@ Partial Public Class frmXeroSetupWindow
     ''' _SaveFlg writes controls out, zero reads them in. The map helpers below take their direction
     ''' from the shared SaveFlg field and read FirstTime and RightMostCol from it too, so all three
     ''' are reset here before any helper runs. Events are inhibited at the start and are switched
-    ''' back on only in the save branch.
+    ''' back on only after a save, even one that fails.
     ''' </summary>
     Public Sub SaveLoadSettings(_SaveFlg As Integer)
         setLastPos("SaveLoadSettings : save " & _SaveFlg, "")
@@ -192,10 +192,9 @@ Partial Public Class frmXeroSetupWindow
             ' released straight after.
             mode = New zfileImport ' Get Modes Function....
             If SaveFlg Then
-                ' Only the first character of the combo text is stored as the mode number, so the
-                ' combo must have text. An empty string makes Substring throw, and the Catch below
-                ' reports it.
-                mapA1Setting(53, "Import: ModeNo", "", txtModeNoCombo.Text.Substring(0, 1), zSheetSettings.dataType.Text, Me.TabImport)
+                ' Only the first character of the combo text is stored as the mode number. An
+                ' empty combo stores an empty mode number.
+                mapA1Setting(53, "Import: ModeNo", "", Strings.Left(txtModeNoCombo.Text, 1), zSheetSettings.dataType.Text, Me.TabImport)
             Else
                 ' On load, modeNo receives the stored value through the ByRef parameter and is
                 ' then used to select the matching combo option and set the label text.
@@ -245,6 +244,8 @@ Partial Public Class frmXeroSetupWindow
             MsgBox("ErrorMessage: " & Err.Description & vbCrLf & vbCrLf & "At Position " & LastErrorPosition & ":" & LastErrorPosition2, MsgBoxStyle.Critical, ApplicationName)
 
             Tools.logs.LogErrorMessage("ErrorMessage: " & Err.Description & " At Position " & LastErrorPosition & ":" & LastErrorPosition2)
+        Finally
+            If _SaveFlg Then SetInhibitEvent(False)
         End Try
     End Sub
 
