@@ -83,9 +83,9 @@ Partial Public Class frmXeroSetupWindow
             Dim addr2 As String
             If ReturnOnlyColRef Then
                 excelHelper.ActiveSheetSelectCellRef(row, col + 1)
-                ' Keeps only the first character of the address as the column letter. For example,
+                ' Keeps the column letters of the address. For example,
                 ' "C7" gives "C".
-                addr2 = Strings.Left(addr, 1)
+                addr2 = addr.TrimEnd("0123456789".ToCharArray())
             Else
                 excelHelper.ActiveSheetSelectCellRef(row + 1, col)
                 addr2 = addr
@@ -162,7 +162,7 @@ Partial Public Class frmXeroSetupWindow
     End Sub
     ''' <summary>
     ''' Builds a comma-separated list in the path boxes. For example, with txtA66 = "B3", a range at
-    ''' C3 makes it "B3,C3". Column mode keeps the first letter, so D5 appends "D". Cell recording
+    ''' C3 makes it "B3,C3". Column mode keeps the column letters, so D5 appends "D". Cell recording
     ''' wins when both flags are set, and with neither set nothing changes.
     ''' </summary>
     Public Sub RefreshMeWhenCellChanges(Range As Microsoft.Office.Interop.Excel.Range)
@@ -182,10 +182,11 @@ Partial Public Class frmXeroSetupWindow
 
         ElseIf frmSetupTrackColumnMovement Then
             t = txtA67.Text
+            Dim colTxt As String = txt.Split(":"c)(0).TrimEnd("0123456789".ToCharArray())
             If t = "" Then
-                txtA67.Text = Strings.Left(txt, 1)
+                txtA67.Text = colTxt
             Else
-                txtA67.Text = t + "," + Strings.Left(txt, 1)
+                txtA67.Text = t + "," + colTxt
             End If
         End If
     End Sub
@@ -235,9 +236,9 @@ Partial Public Class frmXeroSetupWindow
                 frmSetupTrackColumnMovement = True ' Start Recording
                 SetInhibitEvent(False)
                 Button62.Text = "Stop"
-                ' The column path is seeded with the first letter of the active cell, matching the
+                ' The column path is seeded with the column letters of the active cell, matching the
                 ' format RefreshMeWhenCellChanges appends.
-                txtA67.Text = Strings.Left(excelHelper.ActiveGetCellAddress, 1)
+                txtA67.Text = excelHelper.ActiveGetCellAddress.TrimEnd("0123456789".ToCharArray())
             Else
                 frmSetupTrackColumnMovement = False
                 SetInhibitEvent(True)
@@ -268,7 +269,7 @@ Partial Public Class frmXeroSetupWindow
     ''' companies. For "DB" it writes the chosen data file to txtA1, but only when one is returned.
     ''' For "0" it runs the Xero picker, seeded with the current txtA13 value, and fills three boxes
     ''' only when the picker returns True. Other IDs only refresh the display, and exceptions are
-    ''' swallowed.
+    ''' reported before the display is refreshed.
     ''' </summary>
     Public Sub changeCompany(forceXeroLogOnAnPermissions As Boolean) ' Change Company as selecte on Multi Post Tab
         If Trim(txtA5.Text) <> "" Then
@@ -301,7 +302,8 @@ Partial Public Class frmXeroSetupWindow
             ' token-file state.
             SetCompanyConnectionsTxtState()
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            SetCompanyConnectionsTxtState()
         End Try
 
     End Sub
@@ -540,7 +542,7 @@ Partial Public Class frmXeroSetupWindow
 
     Private Sub Button12_Click(sender As Object, e As EventArgs) Handles Button12.Click
         Dim FolderBrowserDialog1 As New FolderBrowserDialog()
-        FolderBrowserDialog1.ShowDialog()
+        If FolderBrowserDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         ' Puts the chosen folder into txtA28. Button13 does the same for txtA30, and Button19 for
         ' InpRegisterPath.
         txtA28.Text = FolderBrowserDialog1.SelectedPath
@@ -548,7 +550,7 @@ Partial Public Class frmXeroSetupWindow
 
     Private Sub Button13_Click(sender As Object, e As EventArgs) Handles Button13.Click
         Dim FolderBrowserDialog1 As New FolderBrowserDialog()
-        FolderBrowserDialog1.ShowDialog()
+        If FolderBrowserDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         txtA30.Text = FolderBrowserDialog1.SelectedPath
 
     End Sub
@@ -572,7 +574,7 @@ Partial Public Class frmXeroSetupWindow
 
     Private Sub Button19_Click(sender As Object, e As EventArgs) Handles Button19.Click
         Dim FolderBrowserDialog1 As New FolderBrowserDialog()
-        FolderBrowserDialog1.ShowDialog()
+        If FolderBrowserDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         InpRegisterPath.Text = FolderBrowserDialog1.SelectedPath
     End Sub
 
@@ -672,6 +674,7 @@ Partial Public Class frmXeroSetupWindow
 
     Private Sub SdfsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SdfsToolStripMenuItem.Click
         templateStructure.TagsUpdate()
+        StopRecord()
         Me.Hide()
 
     End Sub
