@@ -128,6 +128,7 @@ Partial Public Class frmXeroSetupWindow
                 DisplayConnectedCompanyList()
             End If
         End If
+        Me.Show()
 
     End Sub
 
