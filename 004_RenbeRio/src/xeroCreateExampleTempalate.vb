@@ -444,6 +444,7 @@ Public Class xeroCreateExampleTempalate
             .ShowDialog()
         End With
 
+        frmEnd.Dispose()
         frmEnd = Nothing
 
     End Sub
