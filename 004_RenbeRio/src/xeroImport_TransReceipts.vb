@@ -466,7 +466,13 @@ Public Class xeroImport_TransReceipts
                             ' replaces a year-1900 date with today for overpayment items.
                             Case 18 '"TLRcPayDate"
                                 If IsNothing(value) = False Then
-                                    If transFunctions.ValidateDate("Transaction Date", CDate(value)) Then
+                                    Dim dateOk As Boolean = False
+                                    Try
+                                        dateOk = transFunctions.ValidateDate("Transaction Date", CDate(value))
+                                    Catch ex As InvalidCastException
+                                        dateOk = False
+                                    End Try
+                                    If dateOk Then
                                         objLine.TLRcPayDate = CDate(value)
                                     Else
                                         ValueOk = False
@@ -698,7 +704,7 @@ Public Class xeroImport_TransReceipts
                     Else
                         If THContactName <> thisOutsatnding.contactName Then
                             postFeedBackHelper.MarkAsError(rowFirstAllocatedTrans, "Account code has changed in same Receipt Allocation", 0)
-                            MsgBox("Account code has changed in same Receipt Allocation from '" & THContactName & "' to '" & thisOutsatnding.contactName & "' row " & (kvp.Value.RowNumber - 1) & vbNewLine & vbNewLine _
+                            MsgBox("Account code has changed in same Receipt Allocation from '" & THContactName & "' to '" & thisOutsatnding.contactName & "' row " & kvp.Value.RowNumber & vbNewLine & vbNewLine _
                                    & "Under tag TLRcRef make payment ref unique!", vbCritical, ApplicationName)
 
                             Return False
@@ -727,7 +733,7 @@ Public Class xeroImport_TransReceipts
                         ' A sheet payment equal to or above the outstanding amount is capped at
                         ' the outstanding amount, and the excess stays in totalAmount. A smaller
                         ' payment is partial.
-                        If kvp.Value.TLRcPayment >= thisOutsatnding.OutStandingAmountInCurrency Then
+                        If Math.Round(kvp.Value.TLRcPayment, 2) >= Math.Round(thisOutsatnding.OutStandingAmountInCurrency, 2) Then
                             'Full payment
                             thisAllocationAmount = thisOutsatnding.OutStandingAmountInCurrency
 
@@ -740,7 +746,7 @@ Public Class xeroImport_TransReceipts
                             ' error against the tag 5 column.
                             If bitExactToleranceSoNoOverpayment = True Then
                                 ' cannot allow overpayments
-                                postFeedBackHelper.MarkAsError(rowFirstAllocatedTrans, "Allocation cannot be Partial, Outstanding:" & thisOutsatnding.OutStandingAmountInCurrency, 5)
+                                postFeedBackHelper.MarkAsError(kvp.Value.RowNumber, "Allocation cannot be Partial, Outstanding:" & thisOutsatnding.OutStandingAmountInCurrency, 5)
                                 MsgBox("Allocation cannot be Partial, row " & kvp.Value.RowNumber & " Outstanding: " & thisOutsatnding.OutStandingAmountInCurrency, vbCritical, ApplicationName)
                                 Return False
                             End If
@@ -874,8 +880,8 @@ Public Class xeroImport_TransReceipts
 
                         If xeroReceiptsMatcher.outStandingTrans.matchTolerance <> xeroReceiptsMatcherClass.outStandingTransClass.matchToleranceEnum.Overpayments Then
 
-                            postFeedBackHelper.MarkAsError(rowFirstAllocatedTrans, "Cannot over allocate, Outstanding:" & thisOutsatnding.OutStandingAmountInCurrency, 5)
-                            MsgBox("Cannot over allocate, row " & rowFirstAllocatedTrans & ", Outstanding:" & thisOutsatnding.OutStandingAmountInCurrency, vbCritical, ApplicationName)
+                            postFeedBackHelper.MarkAsError(rowFirstAllocatedTrans, "Cannot over allocate, Outstanding:" & If(thisOutsatnding Is Nothing, 0.0, thisOutsatnding.OutStandingAmountInCurrency), 5)
+                            MsgBox("Cannot over allocate, row " & rowFirstAllocatedTrans & ", Outstanding:" & If(thisOutsatnding Is Nothing, 0.0, thisOutsatnding.OutStandingAmountInCurrency), vbCritical, ApplicationName)
                             Return False
                         End If
                         'bit exact so no overpayment allowed
@@ -917,6 +923,11 @@ Public Class xeroImport_TransReceipts
                 End If
             Else
                 'this is to add new lines only
+                If Math.Round(totalAmount, 2) > 0 And xeroReceiptsMatcher.outStandingTrans.matchTolerance <> xeroReceiptsMatcherClass.outStandingTransClass.matchToleranceEnum.Overpayments Then
+                    postFeedBackHelper.MarkAsError(rowFirstAllocatedTrans, "Cannot over allocate, Not allocated:" & totalAmount, 5)
+                    MsgBox("Cannot over allocate, row " & rowFirstAllocatedTrans & ", Not allocated:" & totalAmount, vbCritical, ApplicationName)
+                    Return False
+                End If
                 If postAnswer <> "" Then
                     MsgBox(postAnswer, vbCritical, "VALIDATION")
                     Return False
@@ -931,6 +942,9 @@ Public Class xeroImport_TransReceipts
                 ' Always queues the batch payment and the overpayment lists first. What happens
                 ' next depends on whether the summary is shown.
                 endUpdatedPosting = WelneNexactionToChache(TransactionStaus, totalAmountAllocation, THTransDate, THContactName, Last_TLRcRef, list_of_rows, Last_TLRcCode, Last_TLRcParticulars, Last_TLaddNote)
+                If endUpdatedPosting = False Then
+                    Return False
+                End If
                 LastErrorPosition2 = "SaveTransaction stage 100"
 
                 ' Posting happens only when the summary switch is on. Otherwise the queued items
@@ -940,6 +954,9 @@ Public Class xeroImport_TransReceipts
 
                     ' only post to xero if displaySummary =true
                     endUpdatedPosting = postCacheToXero(TransactionStaus, DataErrorText)
+                    If endUpdatedPosting = False Then
+                        Return False
+                    End If
 
                     ' A positive remainder is posted as an overpayment to the receipt's contact
                     ' only after the batch succeeds. The amount goes to the TLOvrPayCol cell and
@@ -971,6 +988,19 @@ Public Class xeroImport_TransReceipts
                         Else
                             flg_shownWarnigAddRecords = True
                         End If
+                    End If
+                    If Math.Round(totalAmount, 2) > 0 Then
+                        Dim ovrRemain As New TelviVex.xeroTransPay.PostNewOverpayments
+                        ovrRemain.Amount = totalAmount
+                        ovrRemain.row = rowFirstAllocatedTrans
+                        ovrRemain.Referance = Last_TLRcRef
+                        ovrRemain.Date = THTransDate
+                        ovrRemain.BankAccount = xeroReceiptsMatcher.outStandingTrans.bankAccountCode
+                        If xeroOnLine.curDB.contact.getRecByAnyThing(THContactName) = True Then
+                            ovrRemain.TLOverPayContactID = xeroOnLine.curDB.contact.rec.ContactID
+                        End If
+                        excelHelper.ActiveSheetSetCellTextRef(rowFirstAllocatedTrans, TLOvrPayCol, totalAmount)
+                        xeroOnLine.curDB.transactions.transPayment.overPaymentNewList.Add(ovrRemain)
                     End If
                 End If
             End If
@@ -1132,14 +1162,16 @@ Public Class xeroImport_TransReceipts
             ' argument tells the cache whether these are receipts or payments, and the rows list
             ' is kept so results can be written back per row.
             If trans.Invoice.Count > 0 Then
-                xeroOnLine.curDB.transactions.transPayment.Add("BPS", trans, OK, rows, xeroReceiptsMatcher.lastProcessType = xeroReceiptsMatcherClass.ProcessType.Receipts)
+                If Not xeroOnLine.curDB.transactions.transPayment.Add("BPS", trans, OK, rows, xeroReceiptsMatcher.lastProcessType = xeroReceiptsMatcherClass.ProcessType.Receipts) Then
+                    Throw New Exception(OK)
+                End If
             End If
 
 
 
         Catch ex As Exception
-            ' Any exception while queueing is shown to the user and reported as False, and
-            ' processing continues with the next step.
+            ' Any exception while queueing is shown to the user and reported as False, which
+            ' ends validateAndConfirm with False.
             MsgBox("Payment: Transaction Posting Failed" & vbNewLine _
                    & "Error:" & ex.Message,, ApplicationName)
             postedOK = False

@@ -73,6 +73,16 @@ Partial Public Class PostingTests
         templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnExtractButton)
         Assert.Equal({number, "30"}, {CStr(sheet.Range("E12").Text), CStr(sheet.Range("G12").Text)})
 
+        ' More than is outstanding, where no overpayment is allowed: the row is refused and nothing is paid.
+        sheet.Range("C12").Value = 40
+        sheet.Range("D12").Value = "R1"
+        xeroReceiptsMatcher = Nothing
+        Load(zStructureControl.loadTypes.actionOnImportButton)
+        Dim texts = Answered(Sub() Call New xero_Top(zXeroimportType.xeroTransReceipt).Import_Transaction(""))
+        Assert.Contains(texts, Function(t) t.StartsWith("Cannot over allocate"))
+        Assert.StartsWith("ERROR:Cannot over allocate", CStr(sheet.Range("A12").Text))
+        Assert.Equal("30", CStr(xero.Record("Invoices", "InvoiceNumber", number)("AmountDue")))
+
         ' The user types the amount received and its reference, then imports (a new session: no list in memory).
         sheet.Range("C12").Value = 30
         sheet.Range("D12").Value = "R1"
