@@ -875,6 +875,7 @@ headerDataNotReadIn:
 
                         End If
                     End With
+                    frmS1.Dispose()
                     frmS1 = Nothing
                 End If  'DoLookup
             End If
