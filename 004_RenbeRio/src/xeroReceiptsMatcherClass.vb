@@ -181,8 +181,7 @@ Public Class xeroReceiptsMatcherClass
 
         ''' <summary>
         ''' Walks transactionsOrdered in its stored order and returns the first entry that matches,
-        ''' or Nothing. Amounts are compared with OutStandingAmountInCurrency unrounded, using = or
-        ''' &gt;=.
+        ''' or Nothing. Amounts are compared rounded to two places, using = or &gt;=.
         ''' </summary>
         Public Function findTrans(ByVal MatchValue As String, ByVal AcCode As String, ByVal ValueToAllocateInBase As Double) As TelviVex.xeroOutstandingInvoices.outStandingTrans
             Dim result As TelviVex.xeroOutstandingInvoices.outStandingTrans = Nothing
@@ -205,7 +204,7 @@ Public Class xeroReceiptsMatcherClass
                             Case matchByValueEnum.OldestValueOnAccount
                                 ' Needs both the contact account and the exact amount to agree;
                                 ' the invoice number and reference are not checked.
-                                If (.contactAccountNumber = AcCode And .OutStandingAmountInCurrency = ValueToAllocateInBase) Then
+                                If (.contactAccountNumber = AcCode And Math.Round(.OutStandingAmountInCurrency, 2) = Math.Round(ValueToAllocateInBase, 2)) Then
                                     result = kvp.Value
                                     Exit For
                                 End If
@@ -214,7 +213,7 @@ Public Class xeroReceiptsMatcherClass
                             Case matchByValueEnum.ref
                                 Select Case matchTolerance
                                     Case matchToleranceEnum.Exact
-                                        If (.ref2 = MatchValue And .OutStandingAmountInCurrency = ValueToAllocateInBase) Then
+                                        If (.ref2 = MatchValue And Math.Round(.OutStandingAmountInCurrency, 2) = Math.Round(ValueToAllocateInBase, 2)) Then
                                             result = kvp.Value
                                             Exit For
                                         End If
@@ -222,7 +221,7 @@ Public Class xeroReceiptsMatcherClass
                                         ' A receipt of 100 matches a same-reference invoice with
                                         ' 150 outstanding, because 150 >= 100, but not one with 80
                                         ' outstanding.
-                                        If (.ref2 = MatchValue And .OutStandingAmountInCurrency >= ValueToAllocateInBase) Then
+                                        If (.ref2 = MatchValue And Math.Round(.OutStandingAmountInCurrency, 2) >= Math.Round(ValueToAllocateInBase, 2)) Then
                                             result = kvp.Value
                                             Exit For
                                         End If
