@@ -288,6 +288,7 @@ Public Class xeroStaticTopExtract
         Dim WrittenCount As Long = 0
         Dim extractCom As New extractCommon
         Dim frmStatusCount As Long = 0
+        Dim userStopped As Boolean = False
         '....................................................
         If extractCom.GetCodeList(ListNoColumnID, GetDataFromListFlg, codeList) Then
             Dim CodeListTotalCount As Long = Globals.xeroOnLine.curDB.contact.recListID.Count
@@ -319,9 +320,10 @@ Public Class xeroStaticTopExtract
                                     ' xeroContactRecord.Contact inside ExtractLine.
                                     If ExtractLine(TableName, rec.ContactID, rec.Name, procname, rec,
                                                    readCount, WrittenCount, frmStatusCount) = False Then
-                                        ' This Exit For leaves only the loop over the fetched
-                                        ' batch; the cache is still reset below and the loop over
-                                        ' the code list carries on.
+                                        ' This Exit For leaves the loop over the fetched batch;
+                                        ' the cache is still reset below and then the loop over
+                                        ' the code list ends too.
+                                        userStopped = True
                                         Exit For
                                     End If
                                 Next
@@ -329,6 +331,7 @@ Public Class xeroStaticTopExtract
                                 ' written, so the next fetch does not repeat these contacts.
                                 Globals.xeroOnLine.curDB.contactGetPOST.ResetAllCache()
                                 CodeListCount = 0
+                                If userStopped Then Exit For
                             Else
                                 ' If a bulk fetch fails, the last error from xeroOnLine is shown
                                 ' and the code loop ends, but the final LoadRecs after the branch
@@ -379,13 +382,15 @@ Public Class xeroStaticTopExtract
                             For Each rec In Globals.xeroOnLine.curDB.contactGetPOST.jsonBulkGETData.Contacts
                                 If ExtractLine(TableName, rec.ContactID, rec.Name, procname, rec,
                                                readCount, WrittenCount, frmStatusCount) = False Then
-                                    ' This leaves only the loop over the fetched batch; the outer
-                                    ' walk over recListID carries on.
+                                    ' This leaves the loop over the fetched batch; the outer
+                                    ' walk over recListID then ends too.
+                                    userStopped = True
                                     Exit For
                                 End If
                             Next
                             Globals.xeroOnLine.curDB.contactGetPOST.ResetAllCache()
                             CodeListCount = 0
+                            If userStopped Then Exit For
                         Else
                             MsgBox("Erorr getting " & TableName & " : " & Globals.xeroOnLine.getLastErrorMessage)
                             ' A failed fetch shows the error and ends the walk over the cache; the
@@ -403,9 +408,11 @@ Public Class xeroStaticTopExtract
                 MsgBox("No Contacts found to extract or App has been disconnected from Xero.", vbInformation, ApplicationName)
             End If
         End If  'get by code or whole list
-        ' Runs after either path to fetch and write the IDs still queued below the batch size,
-        ' which is how the last partial batch reaches the sheet.
-        If Globals.xeroOnLine.curDB.contactGetPOST.LoadRecs() = True Then
+        ' Runs after either path, unless the user stopped, to fetch and write the IDs still queued
+        ' below the batch size, which is how the last partial batch reaches the sheet.
+        If userStopped Then
+            Globals.xeroOnLine.curDB.contactGetPOST.ResetAllCache()
+        ElseIf Globals.xeroOnLine.curDB.contactGetPOST.LoadRecs() = True Then
             For Each rec In Globals.xeroOnLine.curDB.contactGetPOST.jsonBulkGETData.Contacts
                 If ExtractLine(TableName, rec.ContactID, rec.Name, procname, rec,
                                readCount, WrittenCount, frmStatusCount) = False Then
