@@ -111,8 +111,8 @@ Public Class xeroTrans
     Private Header_THTransRefColumnNo As Long = 0
     Private Header_TLTotIncluOfTaxCol As Long = 0
     ''' <summary>
-    ''' While this is 0, Import_LineLogic adds each line's gross to THPayAmt for any transaction
-    ''' that has a payment.
+    ''' While this is 0 and the header gives no amount, Import_LineLogic adds each line's gross to
+    ''' THPayAmt for any transaction that has a payment.
     ''' </summary>
     Private Header_THPayAmtCol As Long = 0
     ''' <summary>
@@ -230,6 +230,7 @@ Public Class xeroTrans
         ' When TLTotIncluOfTax is tagged, WelneNexactionToCache posts that column's value for
         ' inclusive-tax lines. Otherwise it posts the computed line amount.
         Header_TLTotIncluOfTaxCol = templateStructure.tagDefinitions.GetTagColumnByID(tagDefinitionLine.tagID.TLTotIncluOfTax)
+        Header_THPayAmtCol = templateStructure.tagDefinitions.GetTagColumnByID(tagDefinitionHeader.tagID.THPayAmt)
 
     End Sub
     ''' <summary>
@@ -564,12 +565,12 @@ Public Class xeroTrans
                 Import_ReadOverideHeaderValuesHaveChanged_Set(tagDefinitionHeader.tagID.THTransaction, transHeader.THTransType)
 
                 If Not transHeader.validateType(DataErrorText) Then
-                    transFunctions.lineErrors.Add(1, line.RowErrorText, DataErrorText)
+                    transFunctions.lineErrors.Add(line.RowNumber, line.RowErrorText, DataErrorText)
                     DataErrorText = ""
                 End If
             End If
         End If
-        If Not transHeader.THContactLookup.OverideHeaderValues(transHeader, DataErrorText) Then transFunctions.lineErrors.Add(1, line.RowErrorText, DataErrorText) : DataErrorText = ""
+        If Not transHeader.THContactLookup.OverideHeaderValues(transHeader, DataErrorText) Then transFunctions.lineErrors.Add(line.RowNumber, line.RowErrorText, DataErrorText) : DataErrorText = ""
 
         Return True
     End Function
@@ -904,10 +905,10 @@ Public Class xeroTrans
                 End If
 
             End If
-            ' Zero-price transactions pass only when SW_AllowZeroSalesPrice is on. A transaction
-            ' flagged while only the warning switch is on stops here.
+            ' Zero-price transactions pass when either zero-price setting is on. A flagged
+            ' transaction with both switches off stops here.
             If .TH_HasZeroSalesPrice Then
-                If Not SW_AllowZeroSalesPrice Then
+                If Not SW_AllowZeroSalesPrice And Not SW_AllowZeroSalesPriceWithWarning Then
                     MsgBox("Transaction Zero Sales Price which is not allowed in system settings", MsgBoxStyle.Critical, ApplicationName)
                     Return False
                 End If
@@ -1187,14 +1188,11 @@ Public Class xeroTrans
             ' Any taxed line turns on the tax breakdown in the summary.
             If line.TLDisplayTax <> 0 Then transHeader.TH_HasTaxContent = True
 
-            ' The zero-price flag is raised only when one of the two zero-price settings is on,
-            ' the quantity is not zero and the nett is zero. Import_HeaderLogic and the summary
-            ' read it later.
-            If SW_AllowZeroSalesPrice Or SW_AllowZeroSalesPriceWithWarning Then
-                If line.TLQty <> 0 Then
-                    If line.TLDisplayNett = 0 Then
-                        transHeader.TH_HasZeroSalesPrice = True
-                    End If
+            ' The zero-price flag is raised when the quantity is not zero and the nett is zero.
+            ' Import_HeaderLogic and the summary read it later.
+            If line.TLQty <> 0 Then
+                If line.TLDisplayNett = 0 Then
+                    transHeader.TH_HasZeroSalesPrice = True
                 End If
             End If
 
@@ -1251,10 +1249,10 @@ Public Class xeroTrans
             End If
 
 
-            ' For a payment, each line's gross is added to THPayAmt. For example, lines grossing
-            ' 120 and 60 add 180 to the amount.
+            ' For a payment with no amount given, each line's gross is added to THPayAmt. For
+            ' example, lines grossing 120 and 60 add 180 to the amount.
             If transHeader.SW_hasAPayment Then
-                If Header_THPayAmtCol = 0 Then transHeader.THPayAmt += line.TLDisplayGross
+                If Header_THPayAmtCol = 0 And CDbl(transHeaderMappings.GetHeaderCellValueByTagID(tagDefinitionHeader.tagID.THPayAmt)) = 0 Then transHeader.THPayAmt += line.TLDisplayGross
             End If
 
             If DataErrorText <> "" Then
@@ -1305,8 +1303,9 @@ Public Class xeroTrans
             LastErrorPosition2 = "SaveTransaction stage 2"
 
 
-            ' Message texts are added after all the imported lines, as description-only lines with
-            ' row 0. They are posted but never receive row feedback.
+            ' Message texts are added as description-only lines with row 0, the top message before
+            ' the imported lines and the bottom ones after. They are posted but never receive row
+            ' feedback.
             If Not addLine(transHeader.THMessTop, True) Then
                 Return False
             End If
@@ -1584,6 +1583,7 @@ Public Class xeroTrans
             ' posted straight away, including anything cached earlier. With it off, the
             ' transaction waits for cacheProcess or a company-change flush.
             DidPostSucc = WelneNexactionToCache(TransactionStaus, SW_displaySummary)
+            If Not DidPostSucc Then Return False
             If SW_displaySummary Then
                 DidPostSucc = postCacheToXero(TransactionStaus, PostHeaderErrors)
             Else
@@ -1667,9 +1667,8 @@ Public Class xeroTrans
                 If transCacheClass.retErrorDesc = "" Then
                     For Each rowExcelTmp As Long In transCacheClass.rows
                         If rowExcelTmp > 0 Then
-                            ' The counter advances for every row entry, including row 0 entries,
-                            ' so only the first entry of a transaction receives the reference and
-                            ' ID. If that first entry is row 0, nothing is written.
+                            ' The counter advances only for sheet rows, so the first sheet row of
+                            ' a transaction receives the reference and ID.
                             If rowExcelLandingTrackTmp = 0 Then
                                 If Header_THTransRefColumnNo > 0 Then excelHelper.ActiveSheetSetCellTextRef(rowExcelTmp, Header_THTransRefColumnNo, transCacheClass.retInvoiceNumber)
                                 If Header_THTransIDCol > 0 Then
@@ -1683,8 +1682,8 @@ Public Class xeroTrans
                             postFeedBackHelper.MarkAsPosted(rowExcelTmp, transCacheClass.retInvoiceNumber)
 
                             If TLCRCCol > 0 Then templateStructure.RowExtractCRCWrite(rowExcelTmp)
+                            rowExcelLandingTrackTmp += 1
                         End If
-                        rowExcelLandingTrackTmp += 1
 
                     Next
 
@@ -1718,9 +1717,9 @@ Public Class xeroTrans
                             Else
                                 postFeedBackHelper.MarkAsError(rowExcelTmp, "", 0)
                             End If
+                            rowExcelLandingTrackTmp += 1
 
                         End If
-                        rowExcelLandingTrackTmp += 1
 
                     Next
                     TransactionStaus.Count_Error += 1
@@ -1747,9 +1746,9 @@ Public Class xeroTrans
                         Else
                             postFeedBackHelper.MarkAsError(rowExcelTmp, "", 0)
                         End If
+                        rowExcelLandingTrackTmp += 1
 
                     End If
-                    rowExcelLandingTrackTmp += 1
 
                 Next
 
@@ -1927,8 +1926,9 @@ Public Class xeroTrans
 
     End Function
     ''' <summary>
-    ''' Adds a description-only line with the next key, leaving the row number at 0. Blank text adds
-    ''' nothing. It returns True in every case.
+    ''' Adds a description-only line, leaving the row number at 0. A top line goes before all
+    ''' existing lines, with a key below theirs; others take the next key. Blank text adds nothing.
+    ''' It returns True in every case.
     ''' </summary>
     Public Function addLine(txt As String, topLine As Boolean) As Boolean
 
@@ -1940,8 +1940,21 @@ Public Class xeroTrans
             With lineNew
                 .TLDesc = txt
             End With
-            transLineCount += 1
-            transLines.Add(transLineCount, lineNew)
+            If topLine Then
+                Dim existingLines As New List(Of KeyValuePair(Of Long, transLinesObj))(transLines)
+                Dim topKey As Long = transLineCount
+                For Each kvpTmp As KeyValuePair(Of Long, transLinesObj) In existingLines
+                    If kvpTmp.Key <= topKey Then topKey = kvpTmp.Key - 1
+                Next
+                transLines.Clear()
+                transLines.Add(topKey, lineNew)
+                For Each kvpTmp As KeyValuePair(Of Long, transLinesObj) In existingLines
+                    transLines.Add(kvpTmp.Key, kvpTmp.Value)
+                Next
+            Else
+                transLineCount += 1
+                transLines.Add(transLineCount, lineNew)
+            End If
 
         End If
         addLine = True
@@ -2126,6 +2139,9 @@ Public Class xeroTrans
             THTransType_Name = "#INVALID"
             THTransType_IsOrder = False
             THTransType_IsSales = False
+            THTransType_IsQuote = False
+            THTransType_IsCredit = False
+            THTransType_doesSupportDiscount = False
             Select Case THTransType_code
 
                 Case "SQ"

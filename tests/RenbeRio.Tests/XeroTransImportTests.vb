@@ -22,6 +22,19 @@ Partial Public Class PostingTests
     End Sub
 
     <Fact>
+    Public Sub A_payment_amount_and_a_top_message_given_in_the_header_post_as_given()
+        OpenAndLoad("PaidInvoice.txt")
+        Dim texts = Answered(Sub() Call New xeroTop().DoImportData())
+        Assert.Empty(texts)
+
+        Dim status As String = excelHelper.ActiveSheetGetCellTextByRef(12, 1)
+        Assert.StartsWith("POSTED:INV-", status)
+        Dim invoice = xero.Record("Invoices", "InvoiceNumber", status.Substring(7))
+        Assert.Equal({"10", "20"}, {CStr(invoice("AmountPaid")), CStr(invoice("AmountDue"))})
+        Assert.Equal({"Thank you for your order", "WIDGET-A"}, {CStr(invoice("LineItems")(0)("Description")), CStr(invoice("LineItems")(1)("ItemCode"))})
+    End Sub
+
+    <Fact>
     Public Sub A_line_naming_a_missing_account_with_no_default_account_gets_a_line_error()
         OpenAndLoad("MissingAccount.txt")
         ' As xero_Top.Import_Transaction joins them for a sheet's first row; posting that
