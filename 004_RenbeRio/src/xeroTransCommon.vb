@@ -43,7 +43,7 @@ Public Class xeroTransCommon
     ''' </summary>
     Public Function ShouldUseValue(CellValue As Object) As Boolean
         If Not IsNothing(CellValue) Then
-            If CellValue <> "" Then Return True
+            If CellValue.ToString() <> "" Then Return True
         End If
         Return False
     End Function
