@@ -1106,6 +1106,7 @@ Public Class xeroTransContactUpdateCreate
         ' getDataSummaryForCompare is called before any edit. That summary is compared after
         ' editing to detect an update that changes nothing.
         isNewRecord = Not xeroOnLine.curDB.contact.getRecByID(originalID)
+        If isNewRecord And Not createAllowed Then Return True
         If isNewRecord Then
             contactToAddUpdate = New xeroContactRecord.Contact
             contactToAddUpdate.createBlankSubRecords()
@@ -1173,6 +1174,7 @@ Public Class xeroTransContactUpdateCreate
             If rec.fieldSet(13) Then aPerson(4).EmailAddress = rec.CoEmailAddress5
             If rec.fieldSet(13) Then aPerson(4).IncludeInEmails = rec.CoEmailInc5
             If rec.fieldSet(14) Then .SkypeUserName = rec.CoSkypeUserName
+            If rec.fieldSet(15) Then .TaxNumber = rec.CoTaxNumber
             ' Phone slots follow a fixed layout: 1 takes the phone group, 2 fax, 3 mobile and 0
             ' the DD group. Both write-back methods read the same indexes.
             If rec.fieldSet(21) Then .Phones(1).PhoneCountryCode = rec.CoPhoneContry
@@ -1190,12 +1192,20 @@ Public Class xeroTransContactUpdateCreate
 
         End With
 
-        ' Named persons are added to ContactPersons alongside any already there. A person needs a
+        ' Named persons are added to ContactPersons alongside any already there, unless a person
+        ' with the same first and last name is already present. A person needs a
         ' first or last name; an email alone is dropped. Example: group 10 with only an email
         ' leaves aPerson(1) without a name, so it is skipped.
         For i As Integer = 0 To 4
 
+            Dim personExists As Boolean = False
             If aPerson(i).FirstName <> "" Or aPerson(i).LastName <> "" Then
+                For Each existingPerson As xeroContactRecord.ContactPerson In contactToAddUpdate.ContactPersons
+                    If NullToBlank(existingPerson.FirstName, "") = NullToBlank(aPerson(i).FirstName, "") And NullToBlank(existingPerson.LastName, "") = NullToBlank(aPerson(i).LastName, "") Then personExists = True
+                Next
+            End If
+
+            If (aPerson(i).FirstName <> "" Or aPerson(i).LastName <> "") And Not personExists Then
 
                 Dim newPerson As New xeroContactRecord.ContactPerson
                 newPerson.FirstName = aPerson(i).FirstName
@@ -1626,9 +1636,9 @@ Finished:
                         lookupClass.WriteBackToHeaderTagData(4083, "")
                     End If
                     tempPerson = Nothing
-                    ' Writes the Skype name, and the contact ID under tag 4039.
+                    ' Writes the Skype name, and the tax number under tag 4039.
                     lookupClass.WriteBackToHeaderTagData(4038, .SkypeUserName)
-                    lookupClass.WriteBackToHeaderTagData(4039, .ContactID)
+                    lookupClass.WriteBackToHeaderTagData(4039, .TaxNumber)
                     If IsPurchase Then
                         ' Tax type and default account are shown as code and name through the tax
                         ' and account lists, chosen by IsPurchase.
@@ -1685,6 +1695,9 @@ Finished:
             lookupClass.WriteBackToHeaderTagData(4069, "")
             lookupClass.WriteBackToHeaderTagData(4071, "")
             lookupClass.WriteBackToHeaderTagData(4070, "")
+            lookupClass.WriteBackToHeaderTagData(4005, "")
+            lookupClass.WriteBackToHeaderTagData(4006, "")
+            lookupClass.WriteBackToHeaderTagData(4064, "")
 
 
             lookupClass.WriteBackToHeaderTagData(4009, "")
@@ -1918,8 +1931,8 @@ Finished:
                     End If
                     tempPerson = Nothing
                     lookupClass.writeAssociatedColumn(cellHasData, row, 4038, .SkypeUserName, False)
-                    ' The contact ID is also written under tag 4039, as in the header method.
-                    lookupClass.writeAssociatedColumn(cellHasData, row, 4039, .ContactID, False)
+                    ' The tax number is written under tag 4039, as in the header method.
+                    lookupClass.writeAssociatedColumn(cellHasData, row, 4039, .TaxNumber, False)
                     If IsPurchase Then
                         lookupClass.writeAssociatedColumn(cellHasData, row, 4043, xeroOnLine.curDB.tax.GetCodeAndNameByCode(.AccountsReceivableTaxType), False)
                     Else
@@ -1970,6 +1983,9 @@ Finished:
             lookupClass.writeAssociatedColumn(cellHasData, row, 4069, "", False)
             lookupClass.writeAssociatedColumn(cellHasData, row, 4071, "", False)
             lookupClass.writeAssociatedColumn(cellHasData, row, 4070, "", False)
+            lookupClass.writeAssociatedColumn(cellHasData, row, 4005, "", False)
+            lookupClass.writeAssociatedColumn(cellHasData, row, 4006, "", False)
+            lookupClass.writeAssociatedColumn(cellHasData, row, 4064, "", False)
 
 
             lookupClass.writeAssociatedColumn(cellHasData, row, 4009, "", False)
