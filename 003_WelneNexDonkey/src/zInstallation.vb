@@ -373,10 +373,11 @@ Public Class zInstallation
 
 
                         If andIfNewerCopy Then
-                            ' The existing file is deleted first because CopyFile without the
-                            ' overwrite flag throws when the destination file already exists.
+                            ' The new file is copied beside the old one first, so a failed copy
+                            ' leaves the existing file in place.
+                            .CopyFile(source & "\" & filename, Destination & "\" & filename & ".tmp", True)
                             If .FileExists(Destination & "\" & filename) Then My.Computer.FileSystem.DeleteFile(Destination & "\" & filename)
-                            .CopyFile(source & "\" & filename, Destination & "\" & filename)
+                            .MoveFile(Destination & "\" & filename & ".tmp", Destination & "\" & filename)
                             debugLogToAddinExpressFolder("Copied newer " & source & "\" & filename & " to " & Destination & "\" & filename)
                         End If
                         Return True

@@ -76,7 +76,7 @@ Public Class zInstallation
                 SetupWindowText = "Repository Directory =" & settings.CommonNetworkPath
 
             Else
-                SetupWindowText = "Repository Directory =" & settings.CommonNetworkPath & " NOT VISIBLE"
+                SetupWindowText = "Repository Directory =" & newfolder & " NOT VISIBLE"
 
             End If
 
@@ -229,8 +229,9 @@ Public Class zInstallation
 							   .FileExists(source & "\" & filename) Then
 					If .GetFileInfo(source & "\" & filename).LastWriteTime > .GetFileInfo(Destination & "\" & filename).LastWriteTime Then
 						If andCopy Then
+							.CopyFile(source & "\" & filename, Destination & "\" & filename & ".tmp", True)
 							If .FileExists(Destination & "\" & filename) Then My.Computer.FileSystem.DeleteFile(Destination & "\" & filename)
-							.CopyFile(source & "\" & filename, Destination & "\" & filename)
+							.MoveFile(Destination & "\" & filename & ".tmp", Destination & "\" & filename)
 							debugLogToAddinExpressFolder("Copied " & source & "\" & filename & " to " & Destination & "\" & filename, "", "", "", "", "", "", "", "", "", "", 1024000)
 						End If
 						Return True
