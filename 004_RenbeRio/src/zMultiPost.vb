@@ -203,7 +203,7 @@ OPEN_NEXT_COMPANY:
             ' error in the summary.
             If Not renbeRio.OpenDatabase(multi.currentCodeBeingProcessed.Code, errorTxt) Then
                 multi.saveAbortCode()
-                error_txt = "<h3>Errors</h3><strong>Failed to open company " & multi.currentCodeBeingProcessed.Code & " '" & multi.currentCodeBeingProcessed.PATH & "' please resolve issue by checking the Sage 50 company works OK, and using the [Validate] button on the 'Multi Post' tab of settings.<br><br>Error:" & errorTxt & "</stong>"
+                error_txt = "<h3>Errors</h3><strong>Failed to open company " & multi.currentCodeBeingProcessed.Code & " '" & multi.currentCodeBeingProcessed.PATH & "' please resolve issue by checking the Sage 50 company works OK, and using the [Validate] button on the 'Multi Post' tab of settings.<br><br>Error:" & errorTxt & "</strong>"
                 GoTo SHOW_SUMMARY
             End If
             templateStructure.RowCurrentSetDefaultForImport()
@@ -338,7 +338,7 @@ OPEN_NEXT_COMPANY:
 
             Dim listOfCodes As String = ""
             Try
-                ' Failures while fetching the tenant list are swallowed, so the file is still
+                ' Failures while fetching the tenant list are reported, and the file is still
                 ' written with the instructions and no company sections.
                 If renbeRio.GetCompanyList(True, True) Then
 
@@ -368,7 +368,7 @@ OPEN_NEXT_COMPANY:
 
                 End If
             Catch ex As Exception
-
+                templateStructure.displayAndSendError(ex, "SETUP", Err.Number)
             End Try
             LastErrorPosition2 = "setupListAllPaths : Stage 2 "
 
