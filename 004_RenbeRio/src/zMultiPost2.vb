@@ -87,6 +87,8 @@ Public Class zMultiPost2
                         GoTo GOT_NEXT_SAGE_50_COMPANY
                     End If
                 Next
+                ' Aborted code not in the update list: start from the first entry.
+                resetNow = True
             Else
                 ' resetNow True makes the loop below take the very first entry.
                 resetNow = True
@@ -232,9 +234,13 @@ GOT_NEXT_SAGE_50_COMPANY:
                     mainCompanyOLECode = compList(line).Code
                     mainCompanyName = compList(line).Name
                 End If
-                ' A code listed twice in A5 makes Dictionary.Add throw an ArgumentException.
-                compPostList.Add(line, compList(line))
-                listOfCompaniesToUpdateTxt &= compList(line).Code & ", "
+                ' A code listed twice in A5 is reported as a settings error.
+                If compPostList.ContainsKey(line) Then
+                    txt &= "Companies to Update List: '" & line & "' code is listed more than once" & vbNewLine
+                Else
+                    compPostList.Add(line, compList(line))
+                    listOfCompaniesToUpdateTxt &= compList(line).Code & ", "
+                End If
             Else
                 txt &= "Companies to Update List: '" & line & "' code is not defined in Company Codes List" & vbNewLine
             End If
