@@ -81,9 +81,9 @@ Public Class zServerSettings
         For Each line In fields
             line = Tools.Text.StripHidden(line, 0)
             If Len(line) > 4 Then
-                ' Padding with five pipes gives short lines empty trailing columns. For example,
-                ' "COPY|ALL|INV|xxUser1|New" splits into ten entries: 0-4 filled and 5-9 empty.
-                line = line & "|||||"
+                ' Padding with twelve pipes gives short lines empty trailing columns. For example,
+                ' "COPY|ALL|INV|xxUser1|New" splits into seventeen entries: 0-4 filled and 5-16 empty.
+                line = line & "||||||||||||"
                 Dim FieldsToProces() As String = line.Split(New String() {"|"}, StringSplitOptions.None)
                 LogAdd("")
                 ' Column 1 limits a line to one company: it must match the current company code,
@@ -126,7 +126,7 @@ Public Class zServerSettings
             Dim propertyOptions As String = Trim(FieldsToProces(9))
             Dim propertyConversion As String = Trim(FieldsToProces(10))
             Dim propertyLookupList As String = Trim(FieldsToProces(11))
-            Dim propertyConversionID As Long = 0
+            Dim propertyConversionID As Long = CLng(Val(propertyConversion))
             Dim typeDataTypeID As Long = 0
 
             Dim tmp As zTag = templateStructure.tagDefinitions.GetTagByName(typeAttributeTxt, True)
@@ -148,6 +148,7 @@ Public Class zServerSettings
                         typeDataTypeID = 8
                     Case Else
                         LogAddError("ERROR: DataType not recognised " & typeDataTypeTxt)
+                        Exit Function
                 End Select
                 With tmp
                     .TextLength = propertySize
