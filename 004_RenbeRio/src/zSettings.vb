@@ -80,8 +80,8 @@ Public Class zSettings
 #Region "WelneNex online Settings for GUI"
 
     ''' <summary>
-    ''' Caches the shared global settings file in NetWorkDirectory. Every getter, and every setter
-    ''' except setSimply_DataKey, loads the file on first use, so a later save writes back the
+    ''' Caches the shared global settings file in NetWorkDirectory. Every getter and every setter
+    ''' loads the file on first use, so a later save writes back the
     ''' values read from disk instead of the defaults.
     ''' </summary>
     Public Class zglobalSettings
@@ -169,6 +169,9 @@ Public Class zSettings
             Return Simply_DataKey
         End Function
         Public Sub setSimply_DataKey(ByVal t As String)
+            If Not readIn Then
+                load()
+            End If
             Simply_DataKey = t
         End Sub
         Public Function getRegisterPath() As String
@@ -425,7 +428,7 @@ Public Class zSettings
                 End If
                 ' Built from NetWorkDirectory, so it must come after the second stage; with an
                 ' empty network path it points at \register.mdb.
-                RegisterConnectionStr = "provider=Microsoft.Jet.OLEDB.4.0; data source=" & NetWorkDirectory & "\register.mdb;Jet OLEDB;"
+                RegisterConnectionStr = "provider=Microsoft.Jet.OLEDB.4.0; data source=" & NetWorkDirectory & "\register.mdb;"
 
 
                 Dim myversion As String = My.Application.Info.Version.ToString
