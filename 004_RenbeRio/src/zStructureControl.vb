@@ -392,7 +392,7 @@ AllCleared:
 
             Else
                 ' Reached only when loading tags from the database failed.
-                Last_A1CellValue = Current_A1CellValue
+                Last_A1CellValue = ""
             End If
             LastErrorPosition2 = "StructureControl.LoadStructure stage 8"
             Debug.Print("StructureControl:DONE:" + Tools.timer.getTimeElapsed)
@@ -717,7 +717,7 @@ AllCleared:
         ' Any COM error continues on the next line, so a failed hyperlink read leaves the address
         ' found so far.
         On Error Resume Next
-        scanForHelpWebPage = False
+        scanForHelpWebPage = ""
 
         If templateStructure.WelneNex_TagRow = 0 Then
             Exit Function
