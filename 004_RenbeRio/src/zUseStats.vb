@@ -3,7 +3,7 @@ Imports System.Threading
 Public Class zUseStats
     Dim Directory As String = ""
     Dim FilenameUpdateDate As String = ""
-    Dim MessgaeTreadBusy As Boolean = False
+    Shared MessgaeTreadBusy As Boolean = False
     Dim LicenseNo As Long = 0
     Public UseageURL As String = "https://www.usage-server.example/Reg/webservice/ZServerRegUsage.aspx?d="
 
@@ -53,9 +53,10 @@ Public Class zUseStats
         SaveToFile(Filename, Format(Now(), "yyyyMM"), A1Tag, NewCount, UpdateCount, Count_Delete)
 
         If LicenseNo > 0 Then
-            ' The busy flag is set by the worker itself, so a new upload thread is started only
-            ' when no earlier one has finished its flag handling.
+            ' The busy flag is set here before the thread starts, so a new upload thread is started
+            ' only when no earlier one is still running.
             If MessgaeTreadBusy = False Then
+                MessgaeTreadBusy = True
                 Dim newThread As New Thread(AddressOf DoServerUpdate) ' start up a new thread to send the usage stats
                 newThread.Start()
             End If
@@ -125,7 +126,8 @@ Public Class zUseStats
     End Sub
 
     ''' <summary>
-    ''' Gathers every WelneNex_*.txt file into one query string and deletes those files only if the
+    ''' Gathers every WelneNex_*.txt file into one query string and deletes those files (keeping any
+    ''' counts added meanwhile) only if the
     ''' server answers exactly "YES". Returns False on any other reply or exception, leaving the
     ''' files in place for the next try.
     ''' </summary>
@@ -138,8 +140,10 @@ Public Class zUseStats
             ' deleted here and then rewritten by Update_UpdateDate in DoServerUpdate.
             Dim diar1 As IO.FileInfo() = di.GetFiles("WelneNex_*.txt")
             Dim DataToSend As String = ""
+            Dim SentCounts As New Dictionary(Of String, Long())
 
             For Each dra As FileInfo In diar1
+                If String.Equals(dra.Name, "WelneNex_LastDate.txt", StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim Contnts As String = ""
                 LastErrorPosition2 = "SendDataToServer Reading:" & dra.FullName.ToString
                 Tools.file.ReadFileToText(dra.FullName.ToString, Contnts)
@@ -149,6 +153,7 @@ Public Class zUseStats
                 Dim NewCount As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
                 Dim UpdateCount As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
                 Dim Count_Delete As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
+                SentCounts(dra.FullName) = New Long() {NewCount, UpdateCount, Count_Delete}
                 ' Records stop being added once the payload reaches 2010 characters, though the
                 ' last one added can push it past that. Files skipped this way are still deleted
                 ' when the send succeeds.
@@ -168,6 +173,19 @@ Public Class zUseStats
                 For Each dra As FileInfo In diar1
                     LastErrorPosition2 = "SendDataToServer Deleting:" & dra.FullName.ToString
                     If My.Computer.FileSystem.FileExists(dra.FullName.ToString) Then
+                        If SentCounts.ContainsKey(dra.FullName) Then
+                            Dim NowContnts As String = ""
+                            Tools.file.ReadFileToText(dra.FullName.ToString, NowContnts)
+                            Dim NowYearMonth As String = Tools.Text.ExtractCode(NowContnts, True, ",")
+                            Dim NowTag As String = Tools.Text.ExtractCode(NowContnts, True, ",")
+                            Dim NowNew As Long = ConvertStringToDouble(Tools.Text.ExtractCode(NowContnts, True, ",")) - SentCounts(dra.FullName)(0)
+                            Dim NowUpdate As Long = ConvertStringToDouble(Tools.Text.ExtractCode(NowContnts, True, ",")) - SentCounts(dra.FullName)(1)
+                            Dim NowDelete As Long = ConvertStringToDouble(Tools.Text.ExtractCode(NowContnts, True, ",")) - SentCounts(dra.FullName)(2)
+                            If NowNew <> 0 OrElse NowUpdate <> 0 OrElse NowDelete <> 0 Then
+                                SaveToFile(dra.FullName.ToString, NowYearMonth, NowTag, NowNew, NowUpdate, NowDelete)
+                                Continue For
+                            End If
+                        End If
                         My.Computer.FileSystem.DeleteFile(dra.FullName.ToString)
                     End If
                 Next
