@@ -166,6 +166,7 @@ Public Class zWindowManager
 
         If Not IsNothing(frmStatus) Then
             frmStatus.Hide()
+            frmStatus.Dispose()
             frmStatus = Nothing
         End If
         If Not IsNothing(frmSetupWindow) Then
@@ -181,7 +182,7 @@ Public Class zWindowManager
         ' its next call.
         If frmNoTagsInCellA1IsShowen = True Then
             frmNoTagsInCellA1IsShowen = False
-            frmNoTagsInCellA1.Hide()
+            If Not IsNothing(frmNoTagsInCellA1) Then frmNoTagsInCellA1.Hide()
             frmNoTagsInCellA1 = Nothing
         End If
 
@@ -295,6 +296,7 @@ Public Class zWindowManager
             If ImportType <> "" Then
                 If Globals.dontShowAgainList.Contains(ImportType) Then
                     frmSummaryDisplay = "OK"
+                    .Dispose()
                     Exit Function
                 End If
             End If
@@ -339,6 +341,7 @@ Public Class zWindowManager
             frmSummaryDisplay = .RetOK
 
         End With
+        frm.Dispose()
 
     End Function
 
@@ -462,7 +465,7 @@ Public Class zWindowManager
                 .ShowDialog()
                 ' Copies the user's adjusted gross back into this object, where the caller reads
                 ' it once showModal returns.
-                If grossAmnountForAdjustment <> 0 And ErrorTextAtBottom = "" Then
+                If grossAmnountForAdjustment > 0 And ErrorTextAtBottom = "" Then
                     grossAmnountForAdjustment = .grossAmnountForAdjustment
                 End If
                 If DontShowAgainCode <> "" Then
@@ -482,6 +485,7 @@ Public Class zWindowManager
 
 
             End With
+            frm.Dispose()
 
         End Function
 
@@ -500,13 +504,13 @@ Public Class zWindowManager
     End Sub
 
     ''' <summary>
-    ''' Creates frmNoTagsInCellA1end once and shows it modelessly; a call made while it is visible
-    ''' does nothing. It sets the same shown flag that ALLClose and AllHide use for
-    ''' frmNoTagsInCellA1.
+    ''' Creates frmNoTagsInCellA1end when missing or disposed and shows it modelessly; a call made
+    ''' while it is visible does nothing. It sets the same shown flag that ALLClose and AllHide use
+    ''' for frmNoTagsInCellA1.
     ''' </summary>
     Public Sub frmNoTagsInCellA1endShow()
 
-        If IsNothing(frmNoTagsInCellA1end) Then
+        If IsNothing(frmNoTagsInCellA1end) OrElse frmNoTagsInCellA1end.IsDisposed Then
             frmNoTagsInCellA1end = New frmNoTagsInCellA1end()
         End If
 
@@ -612,6 +616,7 @@ Public Class zWindowManager
         If APPID = "50" Then
             If Not IsNothing(frmSetupWindow) Then
                 If frmSetupWindow.Visible Then Exit Sub
+                frmSetupWindow.Dispose()
             End If
 
             frmSetupWindow = Nothing
@@ -664,6 +669,7 @@ Public Class zWindowManager
             ' Same steps as the "50" branch, for ID "0".
             If Not IsNothing(frmSetupWindow) Then
                 If frmSetupWindow.Visible Then Exit Sub
+                frmSetupWindow.Dispose()
             End If
 
             frmSetupWindow = Nothing
@@ -709,6 +715,7 @@ Public Class zWindowManager
             ' Same steps as the "50" branch, using the QBO setup form.
             If Not IsNothing(frmQboSetupWindow) Then
                 If frmQboSetupWindow.Visible Then Exit Sub
+                frmQboSetupWindow.Dispose()
             End If
 
             frmQboSetupWindow = Nothing
@@ -849,6 +856,7 @@ Public Class zWindowManager
 
         If Not IsNothing(frmStatus) Then
             frmStatus.Hide()
+            frmStatus.Dispose()
         End If
         frmStatus = Nothing
 
