@@ -69,12 +69,12 @@ Public Class zfileImport
                 If My.Computer.FileSystem.FileExists(moveToFolderAndFileName) Then
                     My.Computer.FileSystem.DeleteFile(moveToFolderAndFileName)
                 End If
-            Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
+            Catch ex As Exception
                 MsgBox("Error trying To delete file:" & moveToFolderAndFileName)
             End Try
             Try
                 My.Computer.FileSystem.MoveFile(oneFile, moveToFolderAndFileName)
-            Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
+            Catch ex As Exception
                 MsgBox("Error trying to move file:" & oneFile & " to " & moveToFolderAndFileName)
             End Try
         End If
@@ -127,42 +127,45 @@ Public Class zfileImport
             ImportDirectory = settings.NetWorkDirectory_Examples
         End If
 
-        Select Case fileImportModeNoStr
-            Case "1"
-                ImportBatchOfFiles(False, Row, Col)
-            Case "2"
-                ImportBatchOfFiles(True, Row, Col)
-            Case Else
-                Dim fd As OpenFileDialog = New OpenFileDialog()
-                fd.Title = "Open File Dialog"
-                fd.InitialDirectory = ImportDirectory
-                ' With ImportExtenstion "*.csv", the dialog shows a single "Import files" entry
-                ' that matches that pattern.
-                fd.Filter = "Import files|" & ImportExtenstion
-                fd.RestoreDirectory = True
-                If fd.ShowDialog() = DialogResult.OK Then
-                    Dim cleard As New zClearData
-                    ' The sheet lines are cleared only after the user confirms with OK, so Cancel
-                    ' leaves the sheet untouched.
-                    cleard.ClearData(True, zClearData.clearDataOtion.LinesOnly)
-                    ' Row is passed ByRef, so after the call it is one past the last row written.
-                    If importActualFile(fd.FileName, Row, Col) Then
-                        ' The path and name are stored only when the import succeeded. Tag 1038 is
-                        ' what anyThingToDoAfterImport later moves.
-                        transHeaderMappings.WriteToCellValueByTagID(1038, fd.FileName)
-                        transHeaderMappings.WriteToCellValueByTagID(1039, My.Computer.FileSystem.GetName(fd.FileName))
+        Try
+            Select Case fileImportModeNoStr
+                Case "1"
+                    ImportBatchOfFiles(False, Row, Col)
+                Case "2"
+                    ImportBatchOfFiles(True, Row, Col)
+                Case Else
+                    Dim fd As OpenFileDialog = New OpenFileDialog()
+                    fd.Title = "Open File Dialog"
+                    fd.InitialDirectory = ImportDirectory
+                    ' With ImportExtenstion "*.csv", the dialog shows a single "Import files" entry
+                    ' that matches that pattern.
+                    fd.Filter = "Import files|" & ImportExtenstion
+                    fd.RestoreDirectory = True
+                    If fd.ShowDialog() = DialogResult.OK Then
+                        Dim cleard As New zClearData
+                        ' The sheet lines are cleared only after the user confirms with OK, so Cancel
+                        ' leaves the sheet untouched.
+                        cleard.ClearData(True, zClearData.clearDataOtion.LinesOnly)
+                        ' Row is passed ByRef, so after the call it is one past the last row written.
+                        If importActualFile(fd.FileName, Row, Col) Then
+                            ' The path and name are stored only when the import succeeded. Tag 1038 is
+                            ' what anyThingToDoAfterImport later moves.
+                            transHeaderMappings.WriteToCellValueByTagID(1038, fd.FileName)
+                            transHeaderMappings.WriteToCellValueByTagID(1039, My.Computer.FileSystem.GetName(fd.FileName))
 
+                        End If
+                        ' When the data ran past WelneNex_DataEndRow, ClearData is called again with
+                        ' the first row after the data.
+                        If Row > templateStructure.WelneNex_DataEndRow Then
+                            cleard.ClearData(True, zClearData.clearDataOtion.LinesOnly, Row)
+                        End If
+                        cleard = Nothing
                     End If
-                    ' When the data ran past WelneNex_DataEndRow, ClearData is called again with
-                    ' the first row after the data.
-                    If Row > templateStructure.WelneNex_DataEndRow Then
-                        cleard.ClearData(True, zClearData.clearDataOtion.LinesOnly, Row)
-                    End If
-                    cleard = Nothing
-                End If
-        End Select
-        Call excelHelper.ExcelSpeedScreenUpdating(-1)
-        SetInhibitEvent(False)
+            End Select
+        Finally
+            Call excelHelper.ExcelSpeedScreenUpdating(-1)
+            SetInhibitEvent(False)
+        End Try
     End Sub
 
     ''' <summary>
@@ -314,7 +317,7 @@ Public Class zfileImport
 
             If actalLen > Total Then
                 ReDim Preserve fileFixedSpec_vals(ParamCount + 1)
-                fileFixedSpec_vals(ParamIndex) = CInt(Total - ParamCount)
+                fileFixedSpec_vals(ParamIndex) = CInt(actalLen - Total)
             End If
 
             ' A first line of 15 characters against a Total of 18 stops the import here, before
