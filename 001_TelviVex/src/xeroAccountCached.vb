@@ -30,8 +30,9 @@ Public Class xeroAccountCached
     Private lockWhileLoading As New Object()
     ''' <summary>
     ''' Builds a tab-separated table from jsonCacheData rather than from a filtered list: a header,
-    ''' then one row per cached account in dictionary order. Any exception is swallowed, the
-    ''' hourglass is turned off after the Try, and True is returned in every case.
+    ''' then one row per cached account in dictionary order. Any exception is shown in a message
+    ''' box and False is returned; otherwise the hourglass is turned off after the Try and True is
+    ''' returned.
     ''' </summary>
     Public Function copyToClipBoard() As Boolean
         'copy entire cache to clipboard so that it can be used in other software
@@ -59,7 +60,9 @@ Public Class xeroAccountCached
             Call Tools.Visual.HourGlass(False)
             MsgBox("Data is on Clipboard", vbInformation, ApplicationName)
         Catch ex As Exception
-
+            Call Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            Return False
         End Try
         ' Repeated outside the Try so the cursor is reset even when an exception skipped the call
         ' inside it.

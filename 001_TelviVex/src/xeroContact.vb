@@ -30,7 +30,9 @@ Public Class xeroContact
 
 
         Catch ex As Exception
-
+            Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            Return False
         End Try
         Tools.Visual.HourGlass(False)
         Return True

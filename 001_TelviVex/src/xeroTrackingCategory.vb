@@ -66,7 +66,7 @@ Public Class xeroTrackingCategory
     End Sub
     ''' <summary>
     ''' Copies one line per active category: its name, a tab, then its option names joined with
-    ''' commas. Any exception is swallowed, and the function always returns True.
+    ''' commas. Any exception is shown in a message box and False is returned.
     ''' </summary>
     Public Function copyToClipBoard() As Boolean
         Try
@@ -83,7 +83,9 @@ Public Class xeroTrackingCategory
             Tools.Visual.HourGlass(False)
             MsgBox("Data is on Clipboard", MsgBoxStyle.Information, ApplicationName)
         Catch ex As Exception
-
+            Tools.Visual.HourGlass(False)
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
+            Return False
         End Try
         Tools.Visual.HourGlass(False)
         Return True
