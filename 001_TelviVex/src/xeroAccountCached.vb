@@ -732,6 +732,7 @@ Public Class xeroAccountCached
                     'reload and search again (xero has restored something)
                     ResetAllCache()
                     forceCacheRefreshOnNextRead()
+                    newListView.Dispose()
                     Continue Do
                 End If
 
@@ -743,6 +744,7 @@ Public Class xeroAccountCached
                     End If
                 End If
             End If
+            newListView.Dispose()
             newListView = Nothing
             ' Every path that does not Continue leaves the loop after one pass.
             Exit Do

@@ -707,6 +707,7 @@ Public Class xeroContact
                     If frm.retRefresh Then
                         ResetAllCache()
                         forceCacheRefreshOnNextRead()
+                        frm.Dispose()
                     Else
                         Exit Do
                     End If
@@ -735,6 +736,7 @@ Public Class xeroContact
                         SearchForTyedSoFarWithFilter = frm.ret_Desc
                 End Select
             End If
+            frm.Dispose()
 
         Catch ex As Exception
             DataErrorText = ex.Message

@@ -327,6 +327,7 @@ nxt:
             If frm.retRefresh Then
                 ResetAllCache()
                 forceCacheRefreshOnNextRead()
+                frm.Dispose()
                 GoTo nxt
             End If
 
@@ -335,6 +336,7 @@ nxt:
             End If
         End If
 
+        frm.Dispose()
         frm = Nothing
 
         Return retCode
