@@ -43,9 +43,9 @@ Public Class frmDisplayList2Col
     End Sub
 
     Private Sub ListViewBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListViewBox.SelectedIndexChanged
-        ' OK starts disabled in the designer; any selection enables it, including the one the
-        ' timer makes.
-        Button1.Enabled = True
+        ' OK starts disabled in the designer; a selection enables it, including the one the
+        ' timer makes, and clearing it disables it again.
+        Button1.Enabled = (ListViewBox.SelectedItems.Count > 0)
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button2.Click
