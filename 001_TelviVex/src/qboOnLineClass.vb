@@ -259,7 +259,7 @@ Public Class qboOnLineClass
         globals.qboOnLine = Me
         globals.ApplicationName = ApplicationName_
         globals.cacheFolder = cacheFolder_
-        globals.lastWriteFolder = lastWriteFolder_    ' unused but could do??f
+        globals.lastWriteFolder = lastWriteFolder_
         globals.encryptContactCache = encryptContactCache_
         globals.xeroServer = xeroServer_
         xeroConnection.jsonEndPoint = xeroServerURL(xeroConnection.jsonEndPoint)
