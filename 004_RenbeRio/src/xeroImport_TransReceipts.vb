@@ -466,13 +466,7 @@ Public Class xeroImport_TransReceipts
                             ' replaces a year-1900 date with today for overpayment items.
                             Case 18 '"TLRcPayDate"
                                 If IsNothing(value) = False Then
-                                    Dim dateOk As Boolean = False
-                                    Try
-                                        dateOk = transFunctions.ValidateDate("Transaction Date", CDate(value))
-                                    Catch ex As InvalidCastException
-                                        dateOk = False
-                                    End Try
-                                    If dateOk Then
+                                    If IsDate(value) AndAlso transFunctions.ValidateDate("Transaction Date", CDate(value)) Then
                                         objLine.TLRcPayDate = CDate(value)
                                     Else
                                         ValueOk = False
