@@ -183,10 +183,10 @@ Public Class zA1SheetSettings
     ''' </summary>
     Public Sub SetDefaults()
         LoadIfNeedBe()
-        SetSettingA1(14, True, a1DataTypes.a1boolean)
-        SetSettingA1(15, True, a1DataTypes.a1boolean)
-        SetSettingA1(16, True, a1DataTypes.a1boolean)
-        SetSettingA1(18, True, a1DataTypes.a1boolean)
+        SetSettingA1(SETTINGS._6SHOW_TRANSACTION_SUMMARY, True, a1DataTypes.a1boolean)
+        SetSettingA1(settingsUI.a15_overrideSettingShowNominal, True, a1DataTypes.a1boolean)
+        SetSettingA1(settingsUI.a16_overrideSettingShowTracking, True, a1DataTypes.a1boolean)
+        SetSettingA1(settingsUI.a18_overrideSettingShowProductItem, True, a1DataTypes.a1boolean)
         Save()
     End Sub
 End Class

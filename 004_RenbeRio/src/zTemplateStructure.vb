@@ -809,8 +809,8 @@ Public Class zTemplateStructure
             If CStr(value) = "" And Not writeBlank Then Exit Sub
         End If
         excelHelper.ActiveSheetSetCellTextRef(RowCurrent, tag.ExcelColumnNo, value)
-        ' A status written (tag 1) is where the import leaves the cursor afterwards.
-        If tag.TagID = 1 Then postFeedBackHelper.SetLastRow(RowCurrent)
+        ' A status written (TAGONE) is where the import leaves the cursor afterwards.
+        If tag.TagID = TagIDs.TAGONE Then postFeedBackHelper.SetLastRow(RowCurrent)
         If tag.SQLPrimaryKey Then filterDefinitions.PrimaryKeyAdd(CStr(value))
     End Sub
 

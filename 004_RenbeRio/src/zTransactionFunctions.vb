@@ -96,10 +96,10 @@ Public Class zTransactionFunctions
     End Function
 
     ''' <summary>
-    ''' Rows already posted (status POSTED or WARNING_POSTED in tag 1) are skipped.
+    ''' Rows already posted (status POSTED or WARNING_POSTED in the status column, TAGONE) are skipped.
     ''' </summary>
     Public Function ShouldProcessLine() As Boolean
-        Dim status As String = UCase(CStr(templateStructure.TagRowImportGet(1, False)))
+        Dim status As String = UCase(CStr(templateStructure.TagRowImportGet(TagIDs.TAGONE, False)))
         If status.StartsWith(CELL_POSTED) Or status.StartsWith(CELL_POSTED_WARNING) Then Return False
         Return True
     End Function
