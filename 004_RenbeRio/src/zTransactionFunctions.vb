@@ -129,10 +129,9 @@ Public Class zTransactionFunctions
     ''' </summary>
     Public Function PostNextSheetIfNeedBe() As Boolean
         If Not transHeaderMappings.IsHeaderTagIDMapped(TAG_NEXT_SHEET_COMMAND) Then Return False
-        Dim commandTxt As String = Trim(transHeaderMappings.GetHeaderCellValueByTagID(TAG_NEXT_SHEET_COMMAND))
-        Dim sheetName As String = commandTxt & ":"
-        Dim command As String = Trim(Tools.Text.ExtractCode(sheetName, True, ":"))
-        sheetName = Trim(Tools.Text.ExtractCode(sheetName, True, ":"))
+        Dim rest As String = Trim(transHeaderMappings.GetHeaderCellValueByTagID(TAG_NEXT_SHEET_COMMAND)) & ":"
+        Dim command As String = Trim(Tools.Text.ExtractCode(rest, True, ":"))
+        Dim sheetName As String = Trim(Tools.Text.ExtractCode(rest, True, ":"))
         If sheetName = "" Then Return False
         Select Case UCase(command)
             Case "POSTNEXTSHEET"
