@@ -688,7 +688,7 @@ Public Class qboOnLineClass
 
                                 ' Assigning through the indexer replaces any earlier entry held
                                 ' under the same tenant code.
-                                xeroCompanies(GotIt.OLECode) = xCompany  ' create it so the current_OLECode is known file increate    )
+                                xeroCompanies(GotIt.OLECode) = xCompany
                                 ' current_OLECode is switched to the tenant's own code before
                                 ' setOLECode, so the company and its cache files take the tenant's
                                 ' spelling.

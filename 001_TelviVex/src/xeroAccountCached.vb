@@ -64,8 +64,7 @@ Public Class xeroAccountCached
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, ApplicationName)
             Return False
         End Try
-        ' Repeated outside the Try so the cursor is reset even when an exception skipped the call
-        ' inside it.
+        ' Reached only on success; the Catch resets the cursor itself.
         Call Tools.Visual.HourGlass(False)
         Return True
     End Function

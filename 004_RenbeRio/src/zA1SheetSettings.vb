@@ -125,7 +125,8 @@ Public Class zA1SheetSettings
     End Sub
 
     ''' <summary>
-    ''' True, "True", "T", "Yes", "Y" and "1" count as set; anything else, and blank, as not set.
+    ''' "True", "T", "Yes", "Y", "1" and "-1" (any case; a Boolean True arrives as "True") count as
+    ''' set; anything else, and blank, as not set.
     ''' </summary>
     Private Function IsTrueText(ByVal value As String) As Boolean
         Select Case UCase(Trim(value))
