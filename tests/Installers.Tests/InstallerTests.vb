@@ -64,8 +64,8 @@ Public Class InstallerTests
         MakeFile(local, "WelneNexDonkey.exe", "local donkey", t)
         MakeFile(net, "RenbeRio.dll", "net addin", t.AddHours(1))
 
-        Dim x As New WelneNexDonkey.zInstallation
-        x.syncFolder(net, local, "WelneNexDonkey.exe")
+        Dim installation As New WelneNexDonkey.zInstallation
+        installation.syncFolder(net, local, "WelneNexDonkey.exe")
 
         Assert.Equal("local donkey", File.ReadAllText(Path.Combine(local, "WelneNexDonkey.exe")))
         Assert.Equal("net addin", File.ReadAllText(Path.Combine(local, "RenbeRio.dll")))
@@ -77,8 +77,8 @@ Public Class InstallerTests
         MakeFile(local, "POSTTRAN50.DAT", "reg", Now)
         MakeFile(local, "notes.txt", "notes", Now)
 
-        Dim x As New WelneNexDonkey.zInstallation
-        x.syncFolder(local, net, , , ".DAT")
+        Dim installation As New WelneNexDonkey.zInstallation
+        installation.syncFolder(local, net, , , ".DAT")
 
         Assert.Equal({"POSTTRAN50.DAT"}, Directory.GetFiles(net).Select(Function(f) Path.GetFileName(f)).ToArray())
     End Sub
@@ -91,11 +91,11 @@ Public Class InstallerTests
         MakeFile(local, "same.txt", "local", t)
         MakeFile(local, "gone.txt", "local", t)
 
-        Dim x As New WelneNexDonkey.zInstallation
-        Assert.False(x.compareAndCopyIfNewer("same.txt", net, local, True, True))
-        Assert.False(x.compareAndCopyIfNewer("gone.txt", net, local, True, True))
+        Dim installation As New WelneNexDonkey.zInstallation
+        Assert.False(installation.compareAndCopyIfNewer("same.txt", net, local, True, True))
+        Assert.False(installation.compareAndCopyIfNewer("gone.txt", net, local, True, True))
         File.SetLastWriteTime(Path.Combine(net, "same.txt"), t.AddMinutes(1))
-        Assert.True(x.compareAndCopyIfNewer("same.txt", net, local, True, True))
+        Assert.True(installation.compareAndCopyIfNewer("same.txt", net, local, True, True))
 
         Assert.Equal("net", File.ReadAllText(Path.Combine(local, "same.txt")))
         Assert.Equal("local", File.ReadAllText(Path.Combine(local, "gone.txt")))
@@ -109,12 +109,12 @@ Public Class InstallerTests
             k.SetValue("WorkingDirectory", Path.Combine(root, "local"))
         End Using
 
-        Dim x As New WelneNexDonkey.zInstallation
-        x.createShortCuts("POSTTRANONLINE", "WelneNexInstallersTests")
+        Dim installation As New WelneNexDonkey.zInstallation
+        installation.createShortCuts("POSTTRANONLINE", "WelneNexInstallersTests")
 
-        Assert.Equal(Path.Combine(root, "net"), x.CommonNetworkPath)
-        Assert.Equal(Path.Combine(root, "local"), x.LocalWokingDirectory)
-        Assert.Equal("WelneNex Online", x.appDataDirectory)
+        Assert.Equal(Path.Combine(root, "net"), installation.CommonNetworkPath)
+        Assert.Equal(Path.Combine(root, "local"), installation.LocalWokingDirectory)
+        Assert.Equal("WelneNex Online", installation.appDataDirectory)
     End Sub
 
     <Fact>

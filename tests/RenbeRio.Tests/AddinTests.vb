@@ -141,8 +141,8 @@ Public Class AddinTests
         SaveAndReopen(app.ActiveWorkbook)
 
         Assert.Equal("XEROITEM", a1SheetSettings.GetTemplateTypeInCellA1())
-        Assert.Equal(CObj(True), a1SheetSettings.GetSettingA1(14, zA1SheetSettings.a1DataTypes.a1boolean))
-        Assert.Equal(CObj(False), a1SheetSettings.GetSettingA1(13, zA1SheetSettings.a1DataTypes.a1boolean))
+        Assert.Equal(CObj(True), a1SheetSettings.GetSettingA1(zA1SheetSettings.SETTINGS._6SHOW_TRANSACTION_SUMMARY, zA1SheetSettings.a1DataTypes.a1boolean))
+        Assert.Equal(CObj(False), a1SheetSettings.GetSettingA1(zA1SheetSettings.SETTINGS._5SILENT_MODE, zA1SheetSettings.a1DataTypes.a1boolean))
         Assert.Equal("1,10,20", a1SheetSettings.GetSettingA1(50, zA1SheetSettings.a1DataTypes.a1String, True))
         Assert.Equal("C2", a1SheetSettings.HeaderCursorPath)
         Assert.Equal("B,C", a1SheetSettings.LineCursorPath)

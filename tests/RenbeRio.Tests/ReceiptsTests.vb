@@ -44,7 +44,7 @@ Partial Public Class PostingTests
         Dim sheet As Excel.Worksheet = Open("Receipts.txt")
         Load(zStructureControl.loadTypes.actionOnExtractButton)
         For Each c In {"C3=THTolerance", "C2=Payment/Bank Account"}
-            CType(sheet.Range(c.Split("="c)(0)), Excel.Range).ClearComments()
+            sheet.Range(c.Split("="c)(0)).ClearComments()
             ' As RenbeRioClass.DoExtractData reads the header and the receipt criteria.
             transHeaderMappings.ActiveSheetLoadHeaderx(True, True, True)
             Dim result As Boolean = True
@@ -71,7 +71,7 @@ Partial Public Class PostingTests
         Assert.True(xeroReceiptsMatcher.GetOutStandingBills(xeroReceiptsMatcherClass.ProcessType.Receipts))
         Call New xeroImport_TransReceipts().ExtractDateIntoSheet()
         templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnExtractButton)
-        Assert.Equal({number, "30"}, {CStr(sheet.Range("E12").Text), CStr(sheet.Range("G12").Text)})
+        Assert.Equal({number, "30"}, {sheet.Range("E12").Text, sheet.Range("G12").Text})
 
         ' More than is outstanding, where no overpayment is allowed: the row is refused and nothing is paid.
         sheet.Range("C12").Value = 40
@@ -80,7 +80,7 @@ Partial Public Class PostingTests
         Load(zStructureControl.loadTypes.actionOnImportButton)
         Dim texts = Answered(Sub() Call New xero_Top(zXeroimportType.xeroTransReceipt).Import_Transaction(""))
         Assert.Contains(texts, Function(t) t.StartsWith("Cannot over allocate"))
-        Assert.StartsWith("ERROR:Cannot over allocate", CStr(sheet.Range("A12").Text))
+        Assert.StartsWith("ERROR:Cannot over allocate", sheet.Range("A12").Text)
         Assert.Equal("30", CStr(xero.Record("Invoices", "InvoiceNumber", number)("AmountDue")))
 
         ' The user types the amount received and its reference, then imports (a new session: no list in memory).
@@ -90,7 +90,7 @@ Partial Public Class PostingTests
         Load(zStructureControl.loadTypes.actionOnImportButton)
         Call New xero_Top(zXeroimportType.xeroTransReceipt).Import_Transaction("")
 
-        Assert.Equal("POSTED", CStr(sheet.Range("A12").Text))
+        Assert.Equal("POSTED", sheet.Range("A12").Text)
         Dim invoice = xero.Record("Invoices", "InvoiceNumber", number)
         Assert.Equal({"PAID", "0"}, {CStr(invoice("Status")), CStr(invoice("AmountDue"))})
         Assert.Equal("R1", CStr(xero.Tenant("BatchPayments").Single()("Reference")))
@@ -108,6 +108,6 @@ Partial Public Class PostingTests
                                   updateCellsAfterLookup.doMessage("AndFillInOtherValues", "CONTACT", "Bayside Wholesale Ltd", "12", "6")
                               End Sub))
         Assert.Equal({"Unit 3, Dock Road", "0117 496 0123", "Unit 3, Dock Road", "0117 496 0123"},
-                     {CStr(sheet.Range("C5").Text), CStr(sheet.Range("C6").Text), CStr(sheet.Range("G12").Text), CStr(sheet.Range("H12").Text)})
+                     {sheet.Range("C5").Text, sheet.Range("C6").Text, sheet.Range("G12").Text, sheet.Range("H12").Text})
     End Sub
 End Class
