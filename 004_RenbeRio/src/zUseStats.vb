@@ -126,10 +126,24 @@ Public Class zUseStats
     End Sub
 
     ''' <summary>
+    ''' Reads a stats file back in the order SaveToFile writes it: the month and tag, then the new,
+    ''' updated and deleted counts, which are returned.
+    ''' </summary>
+    Private Function ReadStatsFile(ByVal Filename As String, ByRef YearMonth As String, ByRef A1Tag As String) As Long()
+        Dim Contnts As String = ""
+        Tools.file.ReadFileToText(Filename, Contnts)
+        YearMonth = Tools.Text.ExtractCode(Contnts, True, ",")
+        A1Tag = Tools.Text.ExtractCode(Contnts, True, ",")
+        Dim NewCount As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
+        Dim UpdateCount As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
+        Dim Count_Delete As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
+        Return New Long() {NewCount, UpdateCount, Count_Delete}
+    End Function
+
+    ''' <summary>
     ''' Gathers every WelneNex_*.txt file into one query string and deletes those files (keeping any
-    ''' counts added meanwhile) only if the
-    ''' server answers exactly "YES". Returns False on any other reply or exception, leaving the
-    ''' files in place for the next try.
+    ''' counts added meanwhile) only if the server answers exactly "YES". Returns False on any other
+    ''' reply or exception, leaving the files in place for the next try.
     ''' </summary>
     Private Function SendDataToServer() As Boolean
         SendDataToServer = False
@@ -144,21 +158,16 @@ Public Class zUseStats
 
             For Each dra As FileInfo In diar1
                 If String.Equals(dra.Name, "WelneNex_LastDate.txt", StringComparison.OrdinalIgnoreCase) Then Continue For
-                Dim Contnts As String = ""
+                Dim YearMonth As String = ""
+                Dim A1Tag As String = ""
                 LastErrorPosition2 = "SendDataToServer Reading:" & dra.FullName.ToString
-                Tools.file.ReadFileToText(dra.FullName.ToString, Contnts)
-                LastErrorPosition2 = "SendDataToServer Reading2:" & dra.FullName.ToString
-                Dim YearMonth As String = Tools.Text.ExtractCode(Contnts, True, ",")
-                Dim A1Tag As String = Tools.Text.ExtractCode(Contnts, True, ",")
-                Dim NewCount As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
-                Dim UpdateCount As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
-                Dim Count_Delete As Long = ConvertStringToDouble(Tools.Text.ExtractCode(Contnts, True, ","))
-                SentCounts(dra.FullName) = New Long() {NewCount, UpdateCount, Count_Delete}
+                Dim counts As Long() = ReadStatsFile(dra.FullName, YearMonth, A1Tag)
+                SentCounts(dra.FullName) = counts
                 ' Records stop being added once the payload reaches 2010 characters, though the
                 ' last one added can push it past that. Files skipped this way are still deleted
                 ' when the send succeeds.
                 If Len(DataToSend) < 2010 Then
-                    DataToSend &= YearMonth & "|" & A1Tag & "|" & NewCount & "|" & UpdateCount & "|" & Count_Delete & "|"
+                    DataToSend &= YearMonth & "|" & A1Tag & "|" & counts(0) & "|" & counts(1) & "|" & counts(2) & "|"
                 End If
             Next
 
@@ -174,13 +183,12 @@ Public Class zUseStats
                     LastErrorPosition2 = "SendDataToServer Deleting:" & dra.FullName.ToString
                     If My.Computer.FileSystem.FileExists(dra.FullName.ToString) Then
                         If SentCounts.ContainsKey(dra.FullName) Then
-                            Dim NowContnts As String = ""
-                            Tools.file.ReadFileToText(dra.FullName.ToString, NowContnts)
-                            Dim NowYearMonth As String = Tools.Text.ExtractCode(NowContnts, True, ",")
-                            Dim NowTag As String = Tools.Text.ExtractCode(NowContnts, True, ",")
-                            Dim NowNew As Long = ConvertStringToDouble(Tools.Text.ExtractCode(NowContnts, True, ",")) - SentCounts(dra.FullName)(0)
-                            Dim NowUpdate As Long = ConvertStringToDouble(Tools.Text.ExtractCode(NowContnts, True, ",")) - SentCounts(dra.FullName)(1)
-                            Dim NowDelete As Long = ConvertStringToDouble(Tools.Text.ExtractCode(NowContnts, True, ",")) - SentCounts(dra.FullName)(2)
+                            Dim NowYearMonth As String = ""
+                            Dim NowTag As String = ""
+                            Dim NowCounts As Long() = ReadStatsFile(dra.FullName, NowYearMonth, NowTag)
+                            Dim NowNew As Long = NowCounts(0) - SentCounts(dra.FullName)(0)
+                            Dim NowUpdate As Long = NowCounts(1) - SentCounts(dra.FullName)(1)
+                            Dim NowDelete As Long = NowCounts(2) - SentCounts(dra.FullName)(2)
                             If NowNew <> 0 OrElse NowUpdate <> 0 OrElse NowDelete <> 0 Then
                                 SaveToFile(dra.FullName.ToString, NowYearMonth, NowTag, NowNew, NowUpdate, NowDelete)
                                 Continue For
