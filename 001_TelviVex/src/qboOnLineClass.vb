@@ -543,9 +543,10 @@ Public Class qboOnLineClass
         Dim files As IO.FileInfo() = dirInfo.GetFiles()
 
         For Each file As IO.FileInfo In files
-            ' Case-sensitive prefix match, so "AB1" removes files such as "AB1 Test.lst" that
-            ' CreateCompany_lst_Entry writes with the code first.
-            If file.Name.StartsWith(CompCode) Then
+            ' Case-sensitive match of the code and a space or underscore, so "AB1" removes files
+            ' such as "AB1 Test.lst" that CreateCompany_lst_Entry writes with the code first, and
+            ' "AB1_Contacts.json", but not "AB10_Contacts.json".
+            If file.Name.StartsWith(CompCode & " ") Or file.Name.StartsWith(CompCode & "_") Then
                 file.Delete()  ' Delete each file
             End If
 

@@ -399,7 +399,7 @@ Public Class xeroOnLineClass
 
             'delete cache file.   might not be just lst file, eg: contacts etc
             Try
-                ' Deletes every file whose name starts with the code, including the company's
+                ' Deletes every file named for the code, including the company's
                 ' .lst entry and other caches. File errors are ignored because the
                 ' disconnection itself has already succeeded.
                 Call DeleteCompanyCahceFiles(cacheFolder, CompCode)
@@ -492,13 +492,14 @@ Public Class xeroOnLineClass
 
 
     ''' <summary>
-    ''' Matches by file-name prefix only, so for code "ABC" both "ABC Demo Ltd.lst" and any
-    ''' other "ABC…" cache file are deleted. Subfolders are not searched.
+    ''' Matches the code followed by a space or an underscore, so for code "ABC" both
+    ''' "ABC Demo Ltd.lst" and "ABC_Contacts.json" are deleted, but not "ABC1_Contacts.json".
+    ''' Subfolders are not searched.
     ''' </summary>
     Public Sub DeleteCompanyCahceFiles(directoryPath As String, CompCode As String)
         Dim dirInfo As New DirectoryInfo(directoryPath)
         For Each file As FileInfo In dirInfo.GetFiles()
-            If file.Name.StartsWith(CompCode) = True Then
+            If file.Name.StartsWith(CompCode & " ") Or file.Name.StartsWith(CompCode & "_") Then
                 file.Delete()
             End If
         Next
