@@ -87,8 +87,8 @@ Public Class xeroTokenServerStore
         End If
 
         ' This Static value persists between calls on the same instance, so sending the same token
-        ' twice in a row makes only one server call. It is recorded before the request, so a token
-        ' whose request failed is not resent on a repeat call.
+        ' twice in a row makes only one server call. It is recorded before the request and cleared
+        ' when the request fails, so a repeat call sends that token again.
         Static lastrefresh_token As String = ""
         Dim cParams As String
         Dim custName As String
@@ -118,6 +118,7 @@ Public Class xeroTokenServerStore
         If errNo = "0" Then 'success
             Exit Sub
         Else
+            lastrefresh_token = ""
             If InStr(resp, "<errortxt>") = 0 Then
                 errTxt = "Invalid response from server"
             Else
