@@ -208,8 +208,8 @@ Public Class xeroReceiptsMatcherClass
                                     result = kvp.Value
                                     Exit For
                                 End If
-                            ' Under ref matching only Exact and ExactAndLess can find anything;
-                            ' with Overpayments no entry matches and Nothing is returned.
+                            ' Under ref matching Exact needs the same amount, ExactAndLess no more
+                            ' than is outstanding, and Overpayments any amount.
                             Case matchByValueEnum.ref
                                 Select Case matchTolerance
                                     Case matchToleranceEnum.Exact
@@ -222,6 +222,11 @@ Public Class xeroReceiptsMatcherClass
                                         ' 150 outstanding, because 150 >= 100, but not one with 80
                                         ' outstanding.
                                         If (.ref2 = MatchValue And Math.Round(.OutStandingAmountInCurrency, 2) >= Math.Round(ValueToAllocateInBase, 2)) Then
+                                            result = kvp.Value
+                                            Exit For
+                                        End If
+                                    Case matchToleranceEnum.Overpayments
+                                        If (.ref2 = MatchValue) Then
                                             result = kvp.Value
                                             Exit For
                                         End If

@@ -72,6 +72,11 @@ Partial Public Class PostingTests
         Call New xeroImport_TransReceipts().ExtractDateIntoSheet()
         templateStructControl.doneJob(zStructureControl.doneJobTypes.actionOnExtractButton)
         Assert.Equal({number, "30"}, {sheet.Range("E12").Text, sheet.Range("G12").Text})
+        ' Matched by reference with overpayments allowed, a receipt of more than is outstanding finds the invoice.
+        Dim byReference As New xeroReceiptsMatcherClass.outStandingTransClass
+        byReference.setTolerance("3")
+        byReference.setmatchByValue("REF")
+        Assert.Equal(number, byReference.findTrans("PO 4471", "", 40).InvoiceNumber)
 
         ' More than is outstanding, where no overpayment is allowed: the row is refused and nothing is paid.
         sheet.Range("C12").Value = 40
