@@ -484,7 +484,7 @@ Public Class xeroAccountCached
             If validate And account_Filter = account_FilterType.paymentAccount Then
                 ' *? actually xero will allow someone to post transactions to a revenue account (odd)
                 'real bank account or account with EnablePayments with checked
-                If recX.getAccountClass <> account_FilterType.bank Or recListCode.Item(code).obj.EnablePaymentsToAccount Then
+                If recX.Type = "BANK" Or recListCode.Item(code).obj.EnablePaymentsToAccount Then
                     validate = True
                 Else
                     DataErrorText = "Must be a Bank Account or marked as 'Enable Payments'."
@@ -817,8 +817,9 @@ Public Class xeroAccountCached
 
     ''' <summary>
     ''' Archives the account by posting Status ARCHIVED to Accounts/{AccountID}. Only after that
-    ''' succeeds are its code and ID removed from the lookups, so later searches and validation
-    ''' reject it. Unknown codes and failed requests return False, and exceptions set DataErrorText.
+    ''' succeeds are its code and ID removed from the lookups and the cached list written to file,
+    ''' so later searches and validation reject it. Unknown codes and failed requests return False,
+    ''' and exceptions set DataErrorText.
     ''' </summary>
     Public Function deleteByCode(code As String) As Boolean 'List
         DataErrorText = ""
@@ -840,6 +841,7 @@ Public Class xeroAccountCached
 
                     If recListCode.ContainsKey(code) Then recListCode.Remove(code)
                     If recListID.ContainsKey(ID) Then recListID.Remove(ID)
+                    If IsNothing(jsonCacheData) = False Then jsonCacheData.Accounts.Remove(Guid.Parse(ID))
 
                 End SyncLock
 

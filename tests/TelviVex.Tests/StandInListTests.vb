@@ -27,6 +27,7 @@ Public Class StandInListTests
         Dim err As String = ""
         Assert.True(db.account.validate("200", xeroAccountCached.account_FilterType.revenue, err))
         Assert.False(db.account.validate("200", xeroAccountCached.account_FilterType.expense, err))
+        Assert.Equal({True, False}, {db.account.validate("090", xeroAccountCached.account_FilterType.paymentAccount, err), db.account.validate("200", xeroAccountCached.account_FilterType.paymentAccount, err)})
         Assert.True(db.tax.validate("INPUT2", xeroTaxCode.tax_FilterType.purchase, err, x, False))
         Assert.True(db.currency.validate("EUR", err))
         Assert.True(db.trackingCategory.validateAndGetTrackingOptionID("North", 1, err))

@@ -26,6 +26,9 @@ Public Class StandInMaintenanceTests
         acc.addRecordToUpdate(acc.rec)
         Assert.True(acc.saveAll(False), DataErrorText)
         Assert.True(acc.deleteByCode("472"))
+        ' The cache file written afterwards no longer holds it either.
+        acc.asyncCacheWrite(db.OLECode)
+        acc.ResetAllCache()
 
         Assert.Equal("Stand-in costs renamed", CStr(xero.Record("Accounts", "Code", "471")("Name")))
         Assert.Equal("ARCHIVED", CStr(xero.Record("Accounts", "Code", "472")("Status")))
