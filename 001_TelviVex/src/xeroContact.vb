@@ -520,6 +520,7 @@ Public Class xeroContact
                                     Dim lcode As String = ""
 
                                     If Not IsNothing(r.Value.AccountNumber) Then lcode = r.Value.AccountNumber
+                                    If lcode = "" Then lcode = r.Value.ContactID
                                     If RecCount = 0 Then
                                         If lcode <> "" Then firstSortField = lcode Else firstSortField = r.Value.ContactID
                                         firstName = r.Value.getSearchName
@@ -804,8 +805,10 @@ Public Class xeroContact
                             If recListIDforSearch.ContainsKey(oldSearchKey) Then
                                 recListIDforSearch.Remove(oldSearchKey)
                             End If
+                            If Not IsNothing(recOld.ContactNumber) Then recListContactnumberforSearch.Remove(recOld.ContactNumber)
                             recListID.Remove(aid)
                         End If
+                        If Not IsNothing(jsonCacheData) Then jsonCacheData.Contacts.Remove(aid)
                     End SyncLock
 
                     Return True

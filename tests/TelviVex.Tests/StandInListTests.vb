@@ -68,6 +68,34 @@ Public Class StandInListTests
         qbo.Close()
     End Sub
 
+    <Fact> Public Sub ContactSearchByAccountNumberListsContactsThatHaveNone()
+        Dim online = xero.Open()
+        Dim post = online.curDB.contactGetPOST
+        post.ResetAllCache()
+        For Each name In {"Stand-in Search One", "Stand-in Search Two"}
+            post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = name}, New trackExcelUpdateClass With {.excelRow = 2}, "")
+        Next
+        Assert.True(post.saveAll(), DataErrorText)
+        online.curDB.contact.forceCacheRefreshOnNextRead()
+
+        ' Searching by name in account-number mode lists both in the search window.
+        online.SW_ContactSearchMode = xeroContact.custSuppSearchTypes.id
+        Dim listed As Integer = 0
+        Using timer As New Windows.Forms.Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       For Each frm In Application.OpenForms.OfType(Of frmDisplayList3Col)().ToList()
+                                           listed = CType(Control(frm, "ListViewBox"), ListView).Items.Count
+                                           frm.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            online.curDB.contact.SearchForTyedSoFarWithFilter("Stand-in Search$")
+        End Using
+        online.SW_ContactSearchMode = 0
+        Assert.True(online.curDB.contact.deleteByCode("Stand-in Search One") And online.curDB.contact.deleteByCode("Stand-in Search Two"))
+        Assert.Equal(2, listed)
+    End Sub
+
     Private Shared Function Control(frm As Form, name As String) As Control
         Return frm.Controls.Find(name, True).Single()
     End Function

@@ -38,7 +38,7 @@ Public Class StandInMaintenanceTests
     <Fact> Public Sub ContactsCreateReadUpdateArchive()
         Dim post = db.contactGetPOST
         post.ResetAllCache()
-        post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = "Stand-in Contact", .AccountNumber = "STD001"}, New trackExcelUpdateClass With {.excelRow = 2, .AccountNumber = "STD001"}, "")
+        post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = "Stand-in Contact", .AccountNumber = "STD001", .ContactNumber = "STD-N1"}, New trackExcelUpdateClass With {.excelRow = 2, .AccountNumber = "STD001"}, "")
         ' A second row with the same account number is refused, and the caller is told why.
         Dim refused As String = ""
         Assert.False(post.addRecordToUpdate(New xeroContactRecord.Contact With {.Name = "Again"}, New trackExcelUpdateClass With {.excelRow = 3, .AccountNumber = "STD001"}, refused))
@@ -57,6 +57,11 @@ Public Class StandInMaintenanceTests
         post.addRecordToUpdate(contact, New trackExcelUpdateClass With {.excelRow = 3, .ContactID = contact.ContactID}, "")
         Assert.True(post.saveAll(), DataErrorText)
         Assert.True(db.contact.deleteByCode("STD001"), DataErrorText)
+        ' Archived, it is found neither by its contact number nor in the cache file written afterwards.
+        Assert.False(db.contact.getRecByContactNumber("STD-N1"))
+        db.contact.asyncCacheWrite(db.OLECode)
+        db.contact.ResetAllCache()
+        Assert.False(db.contact.getRecByCode("STD001"))
 
         Dim stored = xero.Record("Contacts", "AccountNumber", "STD001")
         Assert.Equal({"Stand-in Contact Ltd", "ARCHIVED"}, {CStr(stored("Name")), CStr(stored("ContactStatus"))})
