@@ -522,7 +522,7 @@ Public Class xeroContact
                                     If Not IsNothing(r.Value.AccountNumber) Then lcode = r.Value.AccountNumber
                                     If lcode = "" Then lcode = r.Value.ContactID
                                     If RecCount = 0 Then
-                                        If lcode <> "" Then firstSortField = lcode Else firstSortField = r.Value.ContactID
+                                        firstSortField = lcode
                                         firstName = r.Value.getSearchName
                                     End If
 
